@@ -4,8 +4,8 @@ Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Web
 Imports System.Security.Cryptography
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 
 Partial Class PR_CallFroms
     Inherits System.Web.UI.Page

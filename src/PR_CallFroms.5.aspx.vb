@@ -6,8 +6,8 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.IO
 Imports System.Text
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Data.SqlClient
 Imports System.Web.HttpContext
 #End Region

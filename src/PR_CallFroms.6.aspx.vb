@@ -139,7 +139,7 @@ Partial Public Class PR_CallFroms
 
                     strData = strData & "<tr style='text-align:left;'>"
                     If Not IsDBNull(row("EditTime")) Then
-                        strData = strData & "<td>" & CDate(row("EditTime")).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>"
+                        strData = strData & "<td>" & CDate(row("EditTime")).ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>"
                     Else
                         strData = strData & "<td>&nbsp;</td>"
                     End If
@@ -193,7 +193,7 @@ Partial Public Class PR_CallFroms
                     End If
 
                     If Not IsDBNull(row("GivenTime")) Then
-                        strData = strData & "<td>" & CDate(row("GivenTime")).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>"
+                        strData = strData & "<td>" & CDate(row("GivenTime")).ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>"
                     Else
                         strData = strData & "<td>&nbsp;</td>"
                     End If

@@ -3,8 +3,8 @@ Imports System
 Imports System.Data
 Imports System.Text
 Imports System.Web
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Globalization
 #End Region
 

@@ -6,8 +6,8 @@ Imports System.Web.UI.WebControls
 Imports Microsoft.VisualBasic
 Imports System
 Imports System.Data
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Web
 Imports System.Web.UI.HtmlControls
 Imports System.Web.Security

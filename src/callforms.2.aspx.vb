@@ -1,8 +1,8 @@
 Option Strict Off
 Imports System.Web
 Imports System.Web.UI.WebControls
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Drawing.Printing
 Imports System.Web.UI
 Imports System.IO

@@ -5,8 +5,8 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
 Imports System.Buffer
 Imports System.Web.HttpContext
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Text
 Imports System.Data
 
@@ -816,16 +816,6 @@ Partial Class PR_CallFroms
         End Try
 
     End Sub
-
-    Private Shared Function IsSinglePathSegment(ByVal name As String) As Boolean
-        If String.IsNullOrEmpty(name) Then
-            Return True
-        End If
-        If name = "." OrElse name = ".." Then
-            Return False
-        End If
-        Return name.IndexOfAny(Path.GetInvalidFileNameChars()) < 0
-    End Function
 
 #End Region
 

@@ -1,6 +1,6 @@
 Imports System.Data
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Reflection.MethodInfo
 Imports System.Web
 Imports System.Web.HttpContext

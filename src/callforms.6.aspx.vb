@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Web.HttpContext
 Imports System.IO
 

@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="CallForms.aspx.vb" Inherits="PR_CallFroms" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="CallForms.aspx.vb" Inherits="PR_CallFroms" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 
