@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Core
+    Public Class Criteria
+    End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Cylaza.Mediware.CAS.Core
+    Public Class InfusionTransfusionDto
+        Public Property IP_NO As String
+    End Class
+End Namespace

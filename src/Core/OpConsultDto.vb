@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Core
+    Public Class OpConsultDto
+    End Class
+End Namespace
