@@ -1,0 +1,96 @@
+-- The records' tables, created by ./site start where they are missing.
+CREATE TABLE IF NOT EXISTS hospital (
+    mh_code varchar(10) PRIMARY KEY,
+    mhc_desc varchar(200) NOT NULL,
+    mhc_address varchar(400),
+    mhc_phone varchar(50)
+);
+
+CREATE TABLE IF NOT EXISTS hospital_settings (
+    webimagepath varchar(400),
+    defaultunitoftemp char(1)
+);
+
+CREATE TABLE IF NOT EXISTS department (
+    dep_code varchar(10) PRIMARY KEY,
+    dep_name varchar(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS doctor (
+    do_code varchar(10) PRIMARY KEY,
+    doc_name varchar(100) NOT NULL,
+    doc_qual varchar(100),
+    dep_code varchar(10) REFERENCES department
+);
+
+CREATE TABLE IF NOT EXISTS users (
+    us_code varchar(10) PRIMARY KEY,
+    us_name varchar(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS patient_type (
+    ptcode varchar(10) PRIMARY KEY,
+    ptc_desc varchar(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS patient (
+    pt_no bigserial PRIMARY KEY,
+    ptc_ptname varchar(100) NOT NULL,
+    ptc_sex char(1) NOT NULL,
+    ptd_dob timestamp,
+    ptn_yearage integer NOT NULL DEFAULT 0,
+    ptn_monthage integer NOT NULL DEFAULT 0,
+    ptn_dayage integer NOT NULL DEFAULT 0,
+    ptc_nationality varchar(50),
+    religion varchar(50),
+    region varchar(50),
+    occupation varchar(50),
+    ptdesignation varchar(50),
+    marritalstatus varchar(20),
+    nextofkin varchar(100),
+    kinrelation varchar(50),
+    ptc_kincontactno varchar(30),
+    ptc_lophone varchar(30),
+    ptc_mobile varchar(30),
+    ptc_email varchar(100),
+    prphone varchar(30),
+    refdoctor varchar(100),
+    reffrom varchar(100),
+    ptc_loadd1 varchar(100),
+    ptc_loadd2 varchar(100),
+    ptc_loadd3 varchar(100),
+    ptc_loadd4 varchar(100),
+    ptc_lopin varchar(20),
+    ptc_pradd1 varchar(100),
+    ptc_pradd2 varchar(100),
+    ptc_pradd3 varchar(100),
+    ptc_pradd4 varchar(100),
+    ptc_pradd5 varchar(100),
+    prpin varchar(20),
+    ptd_date timestamp,
+    ptcode varchar(10) REFERENCES patient_type,
+    ptc_type char(1),
+    ptc_insurance char(1),
+    employeeid varchar(30),
+    us_code varchar(10) REFERENCES users
+);
+
+CREATE TABLE IF NOT EXISTS visit (
+    opn_key bigserial PRIMARY KEY,
+    pt_no bigint NOT NULL REFERENCES patient,
+    vsd_date timestamp NOT NULL,
+    do_code varchar(10) NOT NULL REFERENCES doctor,
+    dep_code varchar(10) NOT NULL REFERENCES department
+);
+
+CREATE TABLE IF NOT EXISTS admission (
+    ip_no varchar(20) PRIMARY KEY,
+    pt_no bigint NOT NULL REFERENCES patient,
+    admitdate timestamp NOT NULL,
+    dischargedate timestamp,
+    do_code varchar(10) NOT NULL REFERENCES doctor,
+    dep_code varchar(10) NOT NULL REFERENCES department
+);
+
+INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
+INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
