@@ -102,7 +102,7 @@ Partial Class PR_CallFroms
                 strReturn &= "<tbody><tr>"
                 strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Patient ID</td>"
                 If Request("IP_NO") Is Nothing Then
-                    ds = bizInP.GetPatientAdmissonsList(Request("IP_NO"))
+                    ds = bizInP.GetPatientAdmissonsList(Request("PT_NO"))
                     If ds.Rows.Count > 0 Then
                         dt = bizInP.GetInPatientInfo(ds.Rows(0)("IP_NO").ToString)
                         strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(Request("Pt_No").ToString()) & "</strong></td>"

@@ -25,7 +25,8 @@ CREATE TABLE IF NOT EXISTS doctor (
 
 CREATE TABLE IF NOT EXISTS users (
     us_code varchar(10) PRIMARY KEY,
-    us_name varchar(100) NOT NULL
+    us_name varchar(100) NOT NULL,
+    usershortname varchar(30)
 );
 
 CREATE TABLE IF NOT EXISTS patient_type (
@@ -53,6 +54,7 @@ CREATE TABLE IF NOT EXISTS patient (
     ptc_lophone varchar(30),
     ptc_mobile varchar(30),
     ptc_email varchar(100),
+    ptc_bloodgroup varchar(10),
     prphone varchar(30),
     refdoctor varchar(100),
     reffrom varchar(100),
@@ -89,7 +91,38 @@ CREATE TABLE IF NOT EXISTS admission (
     admitdate timestamp NOT NULL,
     dischargedate timestamp,
     do_code varchar(10) NOT NULL REFERENCES doctor,
-    dep_code varchar(10) NOT NULL REFERENCES department
+    dep_code varchar(10) NOT NULL REFERENCES department,
+    bdc_no varchar(20)
+);
+
+CREATE TABLE IF NOT EXISTS vitals (
+    vt_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    vtd_date timestamp NOT NULL,
+    sbp integer,
+    dbp integer,
+    pulse integer,
+    temperature numeric(4,1),
+    respiration integer,
+    weight numeric(5,1),
+    spo2 integer,
+    pco2 numeric(5,1),
+    cvp numeric(5,1),
+    etco2 numeric(5,1),
+    hco3 numeric(5,1),
+    ph numeric(4,2),
+    fhs integer,
+    vtn_hc numeric(5,1),
+    vtn_apgar integer,
+    vtn_abdomgirth numeric(5,1),
+    bowelwash varchar(50)
+);
+
+CREATE TABLE IF NOT EXISTS medicine (
+    itemcode varchar(20) PRIMARY KEY,
+    genericname varchar(100) NOT NULL,
+    medicinename varchar(100) NOT NULL,
+    strength varchar(50)
 );
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;

@@ -14,11 +14,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetInPatientInfo(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT p.pt_no AS ""PatientNo"", p.ptc_ptname AS ""PatientName"", p.ptc_sex AS ""Sex"", p.ptn_yearage AS ""YearAge"", p.ptn_monthage AS ""MonthAge"", p.ptn_dayage AS ""DayAge"", p.ptd_dob AS ""PTD_DOB"", p.ptc_loadd1 AS ""address1"", p.ptc_loadd2 AS ""address2"", COALESCE(p.ptc_loadd3, '') AS ""address3"", a.admitdate AS ""AdmitDate"", a.bdc_no AS ""BedNo"", d.doc_name AS ""DoctorName"", a.do_code AS ""DoCode"" FROM admission a JOIN patient p ON p.pt_no = a.pt_no JOIN doctor d ON d.do_code = a.do_code WHERE a.ip_no = @p0", IpNo)
         End Function
 
         Public Function GetPatientAdmissonsList(ByVal PtNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT ip_no AS ""IP_NO"", admitdate AS ""AdmitDate"" FROM admission WHERE pt_no = CAST(@p0 AS bigint) ORDER BY admitdate DESC", PtNo)
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummary(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
@@ -30,7 +30,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetInPatientADDITIONALInfo(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT p.ptc_bloodgroup AS ""BloodGroup"", p.ptc_nationality AS ""Nationality"", p.marritalstatus AS ""MaritalStatus"", p.religion AS ""Religion"", d.doc_name AS ""Doctor"" FROM admission a JOIN patient p ON p.pt_no = a.pt_no JOIN doctor d ON d.do_code = a.do_code WHERE a.ip_no = @p0", IpNo)
         End Function
 
         Public Function GetIPinitialAssessment(ByVal IpNo As String, ByVal AssessmentType As String) As DataTable
