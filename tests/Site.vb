@@ -3,6 +3,9 @@ Imports System.Net
 Imports System.Xml.Linq
 Imports Npgsql
 
+' The tests share one site and its settings row: they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Reaches the started site over HTTP and puts the tests' own rows into its database.
 Module Site
     Public Const BaseUrl As String = "http://127.0.0.1:8080/"
