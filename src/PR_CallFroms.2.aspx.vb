@@ -34,8 +34,8 @@ Partial Class PR_CallFroms
                 dt_PatientInfo = oIPBLL.GetInPatientInfo(dt_Admissions.Rows(0)("IP_NO").ToString())
                 strResult = strResult.Replace("[IPNO]", Server.HtmlEncode(dt_Admissions.Rows(0)("IP_NO").ToString()))
             Else
-                dt_PatientInfo = oIPBLL.GetInPatientInfo(Request.QueryString("IpNo").ToString())
-                strResult = strResult.Replace("[IPNO]", Server.HtmlEncode(Request.QueryString("IpNo").ToString()))
+                dt_PatientInfo = oIPBLL.GetInPatientInfo(Request.QueryString("IP_NO").ToString())
+                strResult = strResult.Replace("[IPNO]", Server.HtmlEncode(Request.QueryString("IP_NO").ToString()))
             End If
 
             If (dt_PatientInfo.Rows.Count > 0) Then
@@ -76,7 +76,7 @@ Partial Class PR_CallFroms
                 dt_Admissions = oIPBLL.GetPatientAdmissonsList(Request("PT_NO"))
                 oInfusionTransReq.IP_NO = dt_Admissions.Rows(0)("IP_NO").ToString()
             Else
-                oInfusionTransReq.IP_NO = Request.QueryString("IpNo").ToString()
+                oInfusionTransReq.IP_NO = Request.QueryString("IP_NO").ToString()
             End If
 
             dr = oBLL.GetInfusionTransfusionReport(oInfusionTransReq).CreateDataReader()

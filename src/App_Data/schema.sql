@@ -127,3 +127,13 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+CREATE TABLE IF NOT EXISTS infusion_transfusion (
+    it_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    itemlist varchar(200) NOT NULL,
+    do_code varchar(10) REFERENCES doctor,
+    starttime timestamp NOT NULL,
+    endtime timestamp,
+    us_code varchar(10) REFERENCES users
+);
