@@ -137,3 +137,46 @@ CREATE TABLE IF NOT EXISTS infusion_transfusion (
     endtime timestamp,
     us_code varchar(10) REFERENCES users
 );
+
+CREATE TABLE IF NOT EXISTS ip_consultation (
+    opn_key bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    vsd_date timestamp NOT NULL,
+    do_code varchar(10) NOT NULL REFERENCES doctor,
+    othrinvestigation varchar(1000),
+    advice varchar(1000)
+);
+
+CREATE TABLE IF NOT EXISTS investigation (
+    inv_slno bigserial PRIMARY KEY,
+    opn_key bigint NOT NULL REFERENCES ip_consultation,
+    procname varchar(50) NOT NULL,
+    description varchar(200) NOT NULL,
+    remarks varchar(500),
+    reqdate timestamp NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS medicine_request (
+    mr_slno bigserial PRIMARY KEY,
+    opn_key bigint NOT NULL REFERENCES ip_consultation,
+    itemcode varchar(20) NOT NULL REFERENCES medicine,
+    reqdate timestamp NOT NULL,
+    dosage varchar(20),
+    multiplefreq boolean NOT NULL DEFAULT false,
+    frequency varchar(50),
+    route varchar(50),
+    period integer,
+    periodtype char(1),
+    remarks varchar(500),
+    total_qty integer,
+    adv_status integer NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS multi_dosage (
+    md_slno bigserial PRIMARY KEY,
+    mr_slno bigint NOT NULL REFERENCES medicine_request,
+    mutidosagedesc varchar(50),
+    period integer,
+    periodtype char(1),
+    dose numeric NOT NULL
+);
