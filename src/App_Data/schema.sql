@@ -127,3 +127,96 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+CREATE TABLE IF NOT EXISTS infusion_transfusion (
+    it_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    itemlist varchar(200) NOT NULL,
+    do_code varchar(10) REFERENCES doctor,
+    starttime timestamp NOT NULL,
+    endtime timestamp,
+    us_code varchar(10) REFERENCES users
+);
+
+CREATE TABLE IF NOT EXISTS ip_consultation (
+    opn_key bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    vsd_date timestamp NOT NULL,
+    do_code varchar(10) NOT NULL REFERENCES doctor,
+    othrinvestigation varchar(1000),
+    advice varchar(1000)
+);
+
+CREATE TABLE IF NOT EXISTS investigation (
+    inv_slno bigserial PRIMARY KEY,
+    opn_key bigint NOT NULL REFERENCES ip_consultation,
+    procname varchar(50) NOT NULL,
+    description varchar(200) NOT NULL,
+    remarks varchar(500),
+    reqdate timestamp NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS medicine_request (
+    mr_slno bigserial PRIMARY KEY,
+    opn_key bigint NOT NULL REFERENCES ip_consultation,
+    itemcode varchar(20) NOT NULL REFERENCES medicine,
+    reqdate timestamp NOT NULL,
+    dosage varchar(20),
+    multiplefreq boolean NOT NULL DEFAULT false,
+    frequency varchar(50),
+    route varchar(50),
+    period integer,
+    periodtype char(1),
+    remarks varchar(500),
+    total_qty integer,
+    adv_status integer NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS multi_dosage (
+    md_slno bigserial PRIMARY KEY,
+    mr_slno bigint NOT NULL REFERENCES medicine_request,
+    mutidosagedesc varchar(50),
+    period integer,
+    periodtype char(1),
+    dose numeric NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS initial_assessment (
+    ia_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    nac_type varchar(20) NOT NULL,
+    admissiondiagonisedesc varchar(1000),
+    prehistorydesc varchar(1000),
+    dischargediagonisedesc varchar(1000),
+    nac_ambstatus varchar(100),
+    nac_appearance varchar(100),
+    nac_allergy varchar(200),
+    nac_infect varchar(100),
+    nac_isolation varchar(100),
+    nac_restraint varchar(100),
+    nac_orddocode varchar(10) REFERENCES doctor,
+    nac_consentof varchar(100),
+    nac_vulner varchar(200),
+    nan_bradenscore integer,
+    nan_painscore integer,
+    nac_orientedto varchar(200),
+    nan_comascore integer,
+    nac_nutritype varchar(100),
+    nac_nutricat varchar(100),
+    nac_nutricatrem varchar(200),
+    nac_feed varchar(100),
+    nac_hygiene varchar(100),
+    nac_elimination varchar(100),
+    nac_rehabpattern varchar(100),
+    nac_vitals varchar(100),
+    nac_fluidbal varchar(100),
+    nac_recreation varchar(200),
+    nac_habits varchar(200),
+    nac_presenceof varchar(200),
+    nac_valuables varchar(500),
+    nac_educate varchar(500),
+    nac_educaterem varchar(500),
+    nac_referal varchar(500),
+    nac_refdet varchar(500),
+    us_code varchar(10) REFERENCES users
+);
