@@ -92,7 +92,11 @@ CREATE TABLE IF NOT EXISTS admission (
     dischargedate timestamp,
     do_code varchar(10) NOT NULL REFERENCES doctor,
     dep_code varchar(10) NOT NULL REFERENCES department,
-    bdc_no varchar(20)
+    bdc_no varchar(20),
+    iprefdoctor varchar(100),
+    roomtype varchar(50),
+    specialty varchar(100),
+    disstatus varchar(50)
 );
 
 CREATE TABLE IF NOT EXISTS vitals (
@@ -127,3 +131,24 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+-- ICD codes: the diagnoses and causes of death below refer to them.
+CREATE TABLE IF NOT EXISTS icd (
+    icd_code varchar(10) PRIMARY KEY,
+    icc_desc varchar(200) NOT NULL,
+    icc_orgicdcode varchar(10)
+);
+
+-- The diagnoses of an admission: icd_type 1 provisional, otherwise final.
+CREATE TABLE IF NOT EXISTS ip_diagnosis (
+    ipd_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    icd_code varchar(10) NOT NULL REFERENCES icd,
+    icd_type integer NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cause_of_death (
+    pt_no bigint NOT NULL REFERENCES patient,
+    ic_code varchar(10) NOT NULL REFERENCES icd,
+    PRIMARY KEY (pt_no, ic_code)
+);

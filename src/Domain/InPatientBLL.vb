@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatientDataForAdmissionPrint(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT p.ptc_ptname AS ""PatientName"", p.ptc_sex AS ""PTC_SEX"", p.ptn_yearage AS ""ptn_YearAge"", p.ptn_monthage AS ""ptn_MonthAge"", p.ptn_dayage AS ""ptn_Dayage"", p.ptd_dob AS ""PTD_DOB"", concat_ws(' ', NULLIF(p.ptn_yearage, 0) || 'Y', NULLIF(p.ptn_monthage, 0) || 'M', NULLIF(p.ptn_dayage, 0) || 'D') AS ""PtAge"", p.religion AS ""RELIGION"", p.occupation AS ""OCCUPATION"", a.iprefdoctor AS ""IPRefDoctor"", p.marritalstatus AS ""MARRITALSTATUS"", p.kinrelation AS ""REC_DESC"", p.nextofkin AS ""PTC_RELATION"", t.ptc_desc AS ""PTC_DESC"", p.ptc_loadd1 AS ""PTC_LOADD1"", p.ptc_loadd2 AS ""PTC_LOADD2"", p.ptc_loadd3 AS ""PTC_LOADD3"", p.ptc_loadd4 AS ""PTC_LOADD4"", p.ptc_lopin AS ""PTC_LOPIN"", a.bdc_no AS ""BedNo"", d.doc_name AS ""DoctorName"", a.roomtype AS ""RoomType"", a.admitdate AS ""AdmitDate"", dp.dep_name AS ""Dep"", a.specialty AS ""SPECIALTY"", to_char(a.admitdate, 'DD/MM/YYYY') AS ""AdmitDateOnly"", to_char(a.admitdate, 'HH12:MI AM') AS ""AdmitTimeOnly"", p.ptc_lophone AS ""PTC_LOPHONE"" FROM admission a JOIN patient p ON p.pt_no = a.pt_no JOIN doctor d ON d.do_code = a.do_code JOIN department dp ON dp.dep_code = a.dep_code LEFT JOIN patient_type t ON t.ptcode = p.ptcode WHERE a.ip_no = @p0", IpNo)
         End Function
 
         Public Function GetInPatientInfo(ByVal IpNo As String) As DataTable
