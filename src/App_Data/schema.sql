@@ -152,3 +152,12 @@ CREATE TABLE IF NOT EXISTS cause_of_death (
     ic_code varchar(10) NOT NULL REFERENCES icd,
     PRIMARY KEY (pt_no, ic_code)
 );
+
+CREATE TABLE IF NOT EXISTS nursing_note (
+    nn_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    nursingnote_date timestamp NOT NULL,
+    planof_action varchar(400),
+    nursing_note text,
+    us_code varchar(10) REFERENCES users
+);
