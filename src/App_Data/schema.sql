@@ -161,3 +161,26 @@ CREATE TABLE IF NOT EXISTS nursing_note (
     nursing_note text,
     us_code varchar(10) REFERENCES users
 );
+
+-- The history, examination and treatment plan written at admission, one per admission.
+CREATE TABLE IF NOT EXISTS admission_history (
+    ip_no varchar(20) PRIMARY KEY REFERENCES admission,
+    complaints text,
+    history text,
+    ahn_respiration integer,
+    ahn_pulse integer,
+    ahn_sbp integer,
+    ahn_dbp integer,
+    ahn_temprature numeric(4,1),
+    ahn_weight numeric(5,1),
+    generalexam text,
+    diagnosis text,
+    ahc_isolation varchar(200),
+    ahc_vitalsign varchar(200),
+    ahc_diet varchar(200),
+    ahc_activity varchar(200),
+    ahc_plan text,
+    ahn_cost integer,
+    do_code varchar(10) REFERENCES doctor,
+    ahd_entrydate timestamp
+);

@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummary(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT a.bdc_no AS ""BDC_NO"", h.complaints AS ""Complaints"", h.history AS ""History"", COALESCE(CAST(h.ahn_respiration AS varchar), '') AS ""AHN_RESPIRATION"", COALESCE(CAST(h.ahn_pulse AS varchar), '') AS ""AHN_PULSE"", h.ahn_sbp AS ""AHN_SBP"", h.ahn_dbp AS ""AHN_DBP"", COALESCE(CAST(h.ahn_temprature AS varchar), '') AS ""AHN_TEMPRATURE"", COALESCE(CAST(h.ahn_weight AS varchar), '') AS ""AHN_WEIGHT"", h.generalexam AS ""GeneralExam"", h.diagnosis AS ""Diagnosis"", h.ahc_isolation AS ""AHC_ISOLATION"", h.ahc_vitalsign AS ""AHC_VITALSIGN"", h.ahc_diet AS ""AHC_DIET"", h.ahc_activity AS ""AHC_ACTIVITY"", h.ahc_plan AS ""AHC_PLAN"", h.ahn_cost AS ""AHN_COST"", d.doc_name AS ""Doc_name"", h.do_code AS ""DO_CODE"", h.ahd_entrydate AS ""AHD_ENTRYDATE"" FROM admission_history h JOIN admission a ON a.ip_no = h.ip_no LEFT JOIN doctor d ON d.do_code = h.do_code WHERE a.pt_no = CAST(@p0 AS bigint) AND a.admitdate = @p1 AND (COALESCE(@p2, '') = '' OR h.ip_no = @p2)", PtNo, AdmitDate, IpNo)
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummaryGastro(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
