@@ -57,13 +57,13 @@ Partial Class PR_CallFroms
                     intASC_Assess = dr("ASN_EDNSLNO")
                 ElseIf dr("ASC_DESC") = "Isolation" Then
                     intASC_Iso = dr("ASN_EDNSLNO")
-                ElseIf dr("ASC_DESC") = "ASC_DESC='Vitals" Then
+                ElseIf dr("ASC_DESC") = "Vitals" Then
                     intASC_VSign = dr("ASN_EDNSLNO")
                 ElseIf dr("ASC_DESC") = "Diet" Then
                     intASC_Diet = dr("ASN_EDNSLNO")
                 ElseIf dr("ASC_DESC") = "Activity" Then
                     intASC_Activity = dr("ASN_EDNSLNO")
-                ElseIf dr("ASC_DESC") = "Plan'" Then
+                ElseIf dr("ASC_DESC") = "Plan" Then
                     intASC_Plan = dr("ASN_EDNSLNO")
                 ElseIf dr("ASC_DESC") = "GenExam" Then
                     intASC_GenExam = dr("ASN_EDNSLNO")
@@ -233,7 +233,7 @@ Partial Class PR_CallFroms
                     For Each dr As DataRow In DtAdmnSett.Rows
                         If Not IsDBNull(dr("ICD_TYPE")) Then
                             If dr("ICD_TYPE") = 1 Then
-                                FormattedICD_Desc = "? "
+                                FormattedICD_Desc &= "? "
                             End If
                         End If
                         ' ICC_ORGICDCODE is shown in preference to ICD_CODE when present. For

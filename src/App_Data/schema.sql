@@ -184,3 +184,11 @@ CREATE TABLE IF NOT EXISTS admission_history (
     do_code varchar(10) REFERENCES doctor,
     ahd_entrydate timestamp
 );
+
+-- The sections of the admission history page by name, with their numbers.
+CREATE TABLE IF NOT EXISTS admission_setting (
+    asc_desc varchar(30) PRIMARY KEY,
+    asn_ednslno integer NOT NULL
+);
+
+INSERT INTO admission_setting (asc_desc, asn_ednslno) VALUES ('Complaints', 1), ('History', 2), ('Assessment', 3), ('Isolation', 4), ('Vitals', 5), ('Diet', 6), ('Activity', 7), ('Plan', 8), ('GenExam', 9) ON CONFLICT DO NOTHING;

@@ -26,7 +26,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummaryGastro(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT s.asn_ednslno AS ""EDN_SLNO"", v.icc_data AS ""ICC_DATA"", d.doc_name AS ""Doc_name"", h.do_code AS ""DO_CODE"", h.ahd_entrydate AS ""ICD_ENTDATE"" FROM admission_history h JOIN admission a ON a.ip_no = h.ip_no CROSS JOIN LATERAL (VALUES ('Complaints', h.complaints), ('History', h.history), ('Assessment', h.diagnosis), ('Isolation', h.ahc_isolation), ('Vitals', h.ahc_vitalsign), ('Diet', h.ahc_diet), ('Activity', h.ahc_activity), ('Plan', h.ahc_plan), ('GenExam', h.generalexam)) v(asc_desc, icc_data) JOIN admission_setting s ON s.asc_desc = v.asc_desc LEFT JOIN doctor d ON d.do_code = h.do_code WHERE a.pt_no = CAST(@p0 AS bigint) AND a.admitdate = @p1 AND (COALESCE(@p2, '') = '' OR h.ip_no = @p2) ORDER BY s.asn_ednslno", PtNo, AdmitDate, IpNo)
         End Function
 
         Public Function GetInPatientADDITIONALInfo(ByVal IpNo As String) As DataTable
