@@ -92,7 +92,11 @@ CREATE TABLE IF NOT EXISTS admission (
     dischargedate timestamp,
     do_code varchar(10) NOT NULL REFERENCES doctor,
     dep_code varchar(10) NOT NULL REFERENCES department,
-    bdc_no varchar(20)
+    bdc_no varchar(20),
+    iprefdoctor varchar(100),
+    roomtype varchar(50),
+    specialty varchar(100),
+    disstatus varchar(50)
 );
 
 CREATE TABLE IF NOT EXISTS vitals (
@@ -127,6 +131,67 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+-- ICD codes: the diagnoses and causes of death below refer to them.
+CREATE TABLE IF NOT EXISTS icd (
+    icd_code varchar(10) PRIMARY KEY,
+    icc_desc varchar(200) NOT NULL,
+    icc_orgicdcode varchar(10)
+);
+
+-- The diagnoses of an admission: icd_type 1 provisional, otherwise final.
+CREATE TABLE IF NOT EXISTS ip_diagnosis (
+    ipd_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    icd_code varchar(10) NOT NULL REFERENCES icd,
+    icd_type integer NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cause_of_death (
+    pt_no bigint NOT NULL REFERENCES patient,
+    ic_code varchar(10) NOT NULL REFERENCES icd,
+    PRIMARY KEY (pt_no, ic_code)
+);
+
+CREATE TABLE IF NOT EXISTS nursing_note (
+    nn_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    nursingnote_date timestamp NOT NULL,
+    planof_action varchar(400),
+    nursing_note text,
+    us_code varchar(10) REFERENCES users
+);
+
+-- The history, examination and treatment plan written at admission, one per admission.
+CREATE TABLE IF NOT EXISTS admission_history (
+    ip_no varchar(20) PRIMARY KEY REFERENCES admission,
+    complaints text,
+    history text,
+    ahn_respiration integer,
+    ahn_pulse integer,
+    ahn_sbp integer,
+    ahn_dbp integer,
+    ahn_temprature numeric(4,1),
+    ahn_weight numeric(5,1),
+    generalexam text,
+    diagnosis text,
+    ahc_isolation varchar(200),
+    ahc_vitalsign varchar(200),
+    ahc_diet varchar(200),
+    ahc_activity varchar(200),
+    ahc_plan text,
+    ahn_cost integer,
+    do_code varchar(10) REFERENCES doctor,
+    ahd_entrydate timestamp
+);
+
+-- The sections of the admission history page by name, with their numbers.
+CREATE TABLE IF NOT EXISTS admission_setting (
+    asc_desc varchar(30) PRIMARY KEY,
+    asn_ednslno integer NOT NULL
+);
+
+INSERT INTO admission_setting (asc_desc, asn_ednslno) VALUES ('Complaints', 1), ('History', 2), ('Assessment', 3), ('Isolation', 4), ('Vitals', 5), ('Diet', 6), ('Activity', 7), ('Plan', 8), ('GenExam', 9) ON CONFLICT DO NOTHING;
 
 CREATE TABLE IF NOT EXISTS infusion_transfusion (
     it_slno bigserial PRIMARY KEY,

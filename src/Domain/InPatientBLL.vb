@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatientDataForAdmissionPrint(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT p.ptc_ptname AS ""PatientName"", p.ptc_sex AS ""PTC_SEX"", p.ptn_yearage AS ""ptn_YearAge"", p.ptn_monthage AS ""ptn_MonthAge"", p.ptn_dayage AS ""ptn_Dayage"", p.ptd_dob AS ""PTD_DOB"", concat_ws(' ', NULLIF(p.ptn_yearage, 0) || 'Y', NULLIF(p.ptn_monthage, 0) || 'M', NULLIF(p.ptn_dayage, 0) || 'D') AS ""PtAge"", p.religion AS ""RELIGION"", p.occupation AS ""OCCUPATION"", a.iprefdoctor AS ""IPRefDoctor"", p.marritalstatus AS ""MARRITALSTATUS"", p.kinrelation AS ""REC_DESC"", p.nextofkin AS ""PTC_RELATION"", t.ptc_desc AS ""PTC_DESC"", p.ptc_loadd1 AS ""PTC_LOADD1"", p.ptc_loadd2 AS ""PTC_LOADD2"", p.ptc_loadd3 AS ""PTC_LOADD3"", p.ptc_loadd4 AS ""PTC_LOADD4"", p.ptc_lopin AS ""PTC_LOPIN"", a.bdc_no AS ""BedNo"", d.doc_name AS ""DoctorName"", a.roomtype AS ""RoomType"", a.admitdate AS ""AdmitDate"", dp.dep_name AS ""Dep"", a.specialty AS ""SPECIALTY"", to_char(a.admitdate, 'DD/MM/YYYY') AS ""AdmitDateOnly"", to_char(a.admitdate, 'HH12:MI AM') AS ""AdmitTimeOnly"", p.ptc_lophone AS ""PTC_LOPHONE"" FROM admission a JOIN patient p ON p.pt_no = a.pt_no JOIN doctor d ON d.do_code = a.do_code JOIN department dp ON dp.dep_code = a.dep_code LEFT JOIN patient_type t ON t.ptcode = p.ptcode WHERE a.ip_no = @p0", IpNo)
         End Function
 
         Public Function GetInPatientInfo(ByVal IpNo As String) As DataTable
@@ -22,11 +22,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummary(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT a.bdc_no AS ""BDC_NO"", h.complaints AS ""Complaints"", h.history AS ""History"", COALESCE(CAST(h.ahn_respiration AS varchar), '') AS ""AHN_RESPIRATION"", COALESCE(CAST(h.ahn_pulse AS varchar), '') AS ""AHN_PULSE"", h.ahn_sbp AS ""AHN_SBP"", h.ahn_dbp AS ""AHN_DBP"", COALESCE(CAST(h.ahn_temprature AS varchar), '') AS ""AHN_TEMPRATURE"", COALESCE(CAST(h.ahn_weight AS varchar), '') AS ""AHN_WEIGHT"", h.generalexam AS ""GeneralExam"", h.diagnosis AS ""Diagnosis"", h.ahc_isolation AS ""AHC_ISOLATION"", h.ahc_vitalsign AS ""AHC_VITALSIGN"", h.ahc_diet AS ""AHC_DIET"", h.ahc_activity AS ""AHC_ACTIVITY"", h.ahc_plan AS ""AHC_PLAN"", h.ahn_cost AS ""AHN_COST"", d.doc_name AS ""Doc_name"", h.do_code AS ""DO_CODE"", h.ahd_entrydate AS ""AHD_ENTRYDATE"" FROM admission_history h JOIN admission a ON a.ip_no = h.ip_no LEFT JOIN doctor d ON d.do_code = h.do_code WHERE a.pt_no = CAST(@p0 AS bigint) AND a.admitdate = @p1 AND (COALESCE(@p2, '') = '' OR h.ip_no = @p2)", PtNo, AdmitDate, IpNo)
         End Function
 
         Public Function GetPatient_AdmissionTreatmentSummaryGastro(ByVal PtNo As String, ByVal AdmitDate As Date, ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT s.asn_ednslno AS ""EDN_SLNO"", v.icc_data AS ""ICC_DATA"", d.doc_name AS ""Doc_name"", h.do_code AS ""DO_CODE"", h.ahd_entrydate AS ""ICD_ENTDATE"" FROM admission_history h JOIN admission a ON a.ip_no = h.ip_no CROSS JOIN LATERAL (VALUES ('Complaints', h.complaints), ('History', h.history), ('Assessment', h.diagnosis), ('Isolation', h.ahc_isolation), ('Vitals', h.ahc_vitalsign), ('Diet', h.ahc_diet), ('Activity', h.ahc_activity), ('Plan', h.ahc_plan), ('GenExam', h.generalexam)) v(asc_desc, icc_data) JOIN admission_setting s ON s.asc_desc = v.asc_desc LEFT JOIN doctor d ON d.do_code = h.do_code WHERE a.pt_no = CAST(@p0 AS bigint) AND a.admitdate = @p1 AND (COALESCE(@p2, '') = '' OR h.ip_no = @p2) ORDER BY s.asn_ednslno", PtNo, AdmitDate, IpNo)
         End Function
 
         Public Function GetInPatientADDITIONALInfo(ByVal IpNo As String) As DataTable
