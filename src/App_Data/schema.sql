@@ -127,3 +127,131 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+CREATE TABLE IF NOT EXISTS operation_note (
+    otnote_code bigserial PRIMARY KEY,
+    pt_no bigint NOT NULL REFERENCES patient,
+    do_code varchar(10) REFERENCES doctor,
+    onc_mhcode varchar(10) REFERENCES hospital,
+    ot_date timestamp NOT NULL,
+    otstarttime timestamp,
+    otendtime timestamp,
+    tourniquetdurn integer,
+    starttouniquet timestamp,
+    endtourniquet timestamp,
+    preoper text,
+    postoper text,
+    onc_postopinstructions text,
+    ot_desc varchar(100),
+    pos_desc varchar(100),
+    intra_desc varchar(200),
+    approachincision text,
+    bloodtrunits integer,
+    bg_alias varchar(10),
+    estbloodloss numeric(7,2),
+    sentobiopsyyesno char(1),
+    frozensectionyesno char(1),
+    cultureyesno char(1),
+    speci_desc text,
+    oprprocedure text,
+    coursesurg text,
+    oper_findings text,
+    guttersdn text,
+    acldn text,
+    lateralmenidn text,
+    loosedn text,
+    desc_proc text,
+    fatpaddn char(1),
+    klebishdn char(1),
+    patellardn char(1),
+    lateralreldn char(1),
+    dres_desc varchar(200),
+    draintype_desc varchar(100),
+    drain_no integer,
+    suturedtoskinyesno char(1),
+    spongecheckyesno char(1),
+    onn_spongecount integer,
+    onc_spongewhome varchar(100),
+    recover_desc varchar(200),
+    admbed char(1),
+    rtc_desc varchar(100),
+    remarks text,
+    otheradv text
+);
+
+-- surgasst: 2 surgeon, 3 assistant
+CREATE TABLE IF NOT EXISTS operation_surgeon (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    do_code varchar(10) NOT NULL REFERENCES doctor,
+    surgasst integer NOT NULL
+);
+
+-- nursetype: S scrub, C circulating
+CREATE TABLE IF NOT EXISTS operation_nurse (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    us_code varchar(10) NOT NULL REFERENCES users,
+    nursetype char(1) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS operation_anaesthesiologist (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    do_code varchar(10) NOT NULL REFERENCES doctor
+);
+
+CREATE TABLE IF NOT EXISTS operation_anaesthesia (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    as_desc varchar(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS operation_wound_closure (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    wo_desc varchar(100),
+    sm_desc varchar(100)
+);
+
+CREATE TABLE IF NOT EXISTS operation_implant (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    implant_desc varchar(200),
+    sizes varchar(50),
+    totalno integer
+);
+
+CREATE TABLE IF NOT EXISTS operation_postop_order (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    itemcode varchar(20) NOT NULL REFERENCES medicine,
+    vsn_qty numeric(7,2),
+    unc_alias varchar(20),
+    dsc_desc varchar(50),
+    mr_desc varchar(50),
+    remarks text,
+    vsn_days integer,
+    periodtypedesc varchar(20),
+    vsn_number numeric(7,2)
+);
+
+-- The image file is <hospital_settings.webimagepath>/<pt_no>/<phy_desc>/<filename>
+CREATE TABLE IF NOT EXISTS operation_image (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    phy_desc varchar(100) NOT NULL,
+    filename varchar(200) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS operation_procedure (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    procedurename varchar(200) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS operation_type (
+    slno bigserial PRIMARY KEY,
+    otnote_code bigint NOT NULL REFERENCES operation_note,
+    operationtype varchar(100) NOT NULL
+);
