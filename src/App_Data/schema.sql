@@ -126,7 +126,7 @@ CREATE TABLE IF NOT EXISTS medicine (
 );
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
-INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT 'http://127.0.0.1:8080/OTImages', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
 
 CREATE TABLE IF NOT EXISTS operation_note (
     otnote_code bigserial PRIMARY KEY,
