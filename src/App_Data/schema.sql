@@ -284,6 +284,7 @@ CREATE TABLE IF NOT EXISTS initial_assessment (
     nac_referal varchar(500),
     nac_refdet varchar(500),
     us_code varchar(10) REFERENCES users
+);
 
 CREATE TABLE IF NOT EXISTS operation_note (
     otnote_code bigserial PRIMARY KEY,
