@@ -127,3 +127,103 @@ CREATE TABLE IF NOT EXISTS medicine (
 
 INSERT INTO hospital (mh_code, mhc_desc, mhc_address, mhc_phone) VALUES ('01', 'General Hospital', 'Main Road', '0000 000000') ON CONFLICT DO NOTHING;
 INSERT INTO hospital_settings (webimagepath, defaultunitoftemp) SELECT '', 'C' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+
+CREATE TABLE IF NOT EXISTS pain_assessment (
+    pan_slno serial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    pan_cnt integer NOT NULL,
+    pad_takendate timestamp NOT NULL,
+    pan_painscore integer,
+    pad_takentimeintervention timestamp,
+    pan_painscoreintervention integer,
+    pac_complication varchar(200),
+    us_code varchar(10) REFERENCES users
+);
+
+CREATE TABLE IF NOT EXISTS pain_medicine (
+    pan_slno integer NOT NULL REFERENCES pain_assessment,
+    itemcode varchar(20) NOT NULL REFERENCES medicine
+);
+
+CREATE TABLE IF NOT EXISTS blood_sugar (
+    bsc_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    bsc_date timestamp NOT NULL,
+    time_type varchar(50),
+    blood_sugar numeric,
+    urine_keto varchar(20),
+    insu_type varchar(50),
+    insu_dose numeric,
+    us_code varchar(10) REFERENCES users,
+    verified_us_code varchar(10) REFERENCES users
+);
+
+CREATE TABLE IF NOT EXISTS braden_score (
+    br_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    br_date timestamp NOT NULL,
+    br_shift char(1) NOT NULL,
+    brn_desc varchar(200) NOT NULL,
+    brn_score integer
+);
+
+CREATE TABLE IF NOT EXISTS braden_intervention (
+    nur_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    br_date timestamp NOT NULL,
+    br_shift char(1) NOT NULL,
+    nur_desc varchar(200) NOT NULL,
+    nur_score char(1)
+);
+
+CREATE TABLE IF NOT EXISTS braden_turning (
+    turn_slno bigserial PRIMARY KEY,
+    ip_no varchar(20) NOT NULL REFERENCES admission,
+    br_date timestamp NOT NULL,
+    br_shift char(1) NOT NULL,
+    turndesc varchar(200) NOT NULL,
+    turn_2h varchar(20),
+    turn_4h varchar(20),
+    turn_6h varchar(20),
+    turn_8h varchar(20),
+    turn_10h varchar(20),
+    turn_12h varchar(20)
+);
+
+CREATE TABLE IF NOT EXISTS er_physician_assessment (
+    pt_no bigint NOT NULL REFERENCES patient,
+    opn_key bigint PRIMARY KEY REFERENCES visit,
+    erc_examtime varchar(20),
+    erc_othcadrisk varchar(200),
+    erc_labother varchar(400),
+    erc_ecg char(1),
+    erc_ecginterpretation varchar(400),
+    erc_xray char(1),
+    erc_xrayinterpretation varchar(400)
+);
+
+CREATE TABLE IF NOT EXISTS er_medicine (
+    erm_slno bigserial PRIMARY KEY,
+    opn_key bigint NOT NULL REFERENCES visit,
+    itemcode varchar(20) NOT NULL REFERENCES medicine,
+    dosage varchar(50),
+    route varchar(50),
+    do_code varchar(10) REFERENCES doctor,
+    edittime timestamp,
+    checkedby varchar(10) REFERENCES users,
+    givenby varchar(10) REFERENCES users,
+    giventime timestamp
+);
+
+CREATE TABLE IF NOT EXISTS doctor_reference (
+    ref_slno bigserial PRIMARY KEY,
+    pt_no bigint NOT NULL REFERENCES patient,
+    ip_no varchar(20) REFERENCES admission,
+    reqdoc_code varchar(10) NOT NULL REFERENCES doctor,
+    doctorto_code varchar(10) NOT NULL REFERENCES doctor,
+    vreqtodate timestamp NOT NULL,
+    visitremarks varchar(2000),
+    replyremark varchar(2000),
+    reqtype varchar(50),
+    visittype varchar(50)
+);

@@ -38,23 +38,30 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetIPBARDENdates(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT DISTINCT CAST(br_date AS date) AS ""BR_DATE"" FROM (SELECT br_date FROM braden_score WHERE ip_no = @p0 UNION ALL SELECT br_date FROM braden_intervention WHERE ip_no = @p0 UNION ALL SELECT br_date FROM braden_turning WHERE ip_no = @p0) b ORDER BY 1 DESC", IpNo)
         End Function
 
         Public Function GetIPBARDENcategoryScore(ByVal IpNo As String, ByVal BrDate As Date, ByVal Shift As String, ByVal Category As String, ByVal FieldName As String) As DataTable
-            Throw New NotImplementedException()
+            Select Case FieldName
+                Case "TURNDESC"
+                    Return DataAccess.GetDataTable("SELECT turndesc AS ""TURNDESC"", turn_2h AS ""TURN_2H"", turn_4h AS ""TURN_4H"", turn_6h AS ""TURN_6H"", turn_8h AS ""TURN_8H"", turn_10h AS ""TURN_10H"", turn_12h AS ""TURN_12H"" FROM braden_turning WHERE ip_no = @p0 AND CAST(br_date AS date) = CAST(@p1 AS date) AND br_shift = @p2 AND turndesc = @p3 ORDER BY br_date DESC", IpNo, BrDate, Shift, Category)
+                Case "NUR_DESC"
+                    Return DataAccess.GetDataTable("SELECT nur_score AS ""NUR_score"" FROM braden_intervention WHERE ip_no = @p0 AND CAST(br_date AS date) = CAST(@p1 AS date) AND br_shift = @p2 AND nur_desc = @p3 ORDER BY br_date DESC", IpNo, BrDate, Shift, Category)
+                Case Else
+                    Return DataAccess.GetDataTable("SELECT brn_score AS ""BRN_score"" FROM braden_score WHERE ip_no = @p0 AND CAST(br_date AS date) = CAST(@p1 AS date) AND br_shift = @p2 AND brn_desc = @p3 ORDER BY br_date DESC", IpNo, BrDate, Shift, Category)
+            End Select
         End Function
 
         Public Function GetIPpainAssessment(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT p.pan_slno AS ""pan_slno"", p.pan_cnt AS ""pan_cnt"", p.pad_takendate AS ""pad_takendate"", p.pan_painscore AS ""pan_PainScore"", p.pad_takentimeintervention AS ""pad_takentimeIntervention"", p.pan_painscoreintervention AS ""pan_PainScoreIntervention"", p.pac_complication AS ""pac_complication"", u.us_name AS ""USC_NAME"" FROM pain_assessment p LEFT JOIN users u ON u.us_code = p.us_code WHERE p.ip_no = @p0", IpNo)
         End Function
 
         Public Function GetIPpainMedicines(ByVal PainSlno As Integer, ByVal PainCnt As Integer) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT m.medicinename AS ""ITC_DESC"" FROM pain_medicine pm JOIN pain_assessment p ON p.pan_slno = pm.pan_slno JOIN medicine m ON m.itemcode = pm.itemcode WHERE pm.pan_slno = @p0 AND p.pan_cnt = @p1", PainSlno, PainCnt)
         End Function
 
         Public Function GetIPBloodSugarDetails(ByVal IpNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT b.bsc_date AS ""BSC_DATE"", b.time_type AS ""TIME_TYPE"", to_char(b.bsc_date, 'HH12:MI AM') AS ""RES_TIME"", b.blood_sugar AS ""BLOOD_SUGAR"", b.urine_keto AS ""URINE_KETO"", b.insu_type AS ""INSU_TYPE"", b.insu_dose AS ""INSU_DOSE"", u.us_name AS ""USC_NAME"", v.us_name AS ""VERFIEDUSER"" FROM blood_sugar b LEFT JOIN users u ON u.us_code = b.us_code LEFT JOIN users v ON v.us_code = b.verified_us_code WHERE b.ip_no = @p0", IpNo)
         End Function
 
     End Class
