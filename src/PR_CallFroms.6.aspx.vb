@@ -77,6 +77,7 @@ Partial Public Class PR_CallFroms
             ' OP Patient Info
             Dim strPTInfo As String = generateOPPatientInfo("OP")
             strTemplate = strTemplate.Replace("[tableIPPatientInfo]", strPTInfo)
+            strTemplate = strTemplate.Replace("[AdditionalInfo]", "")
 
             Dim dtPhysican As New DataTable
             Dim strData As String = ""

@@ -356,7 +356,7 @@ Partial Class PR_CallFroms
                     For Each dr1 As DataRow In dtRef.Select("", "VREQTODATE DESC")
                         RefString += "<tr>"
                         RefString += "<td align='center'>"
-                        RefString += i
+                        RefString &= i
                         RefString += "</td>"
                         RefString += "<td>"
                         RefString += "Dr." & Server.HtmlEncode(Convert.ToString(dr1("DOCTORTONAME")))
