@@ -9,7 +9,7 @@ Public Class AssessmentTests
         Dim ptNo As Long = NewPatient(name, "F")
         Sql("INSERT INTO users VALUES ('TU1', 'test nurse', 'nurse1'), ('TU2', 'test sister', 'sister2') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO medicine VALUES ('TM1', 'paracetamol', 'Calpol', '500 mg'), ('TM2', 'ibuprofen', 'Brufen', '400 mg') ON CONFLICT DO NOTHING")
-        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code) VALUES (@p0, @p1, '2024-04-30 09:00', 'TDR1', 'TD1')", "A" & ptNo, ptNo)
+        Admit(ptNo, "A", "2024-04-30 09:00")
         Return ptNo
     End Function
 

@@ -1,18 +1,10 @@
 Public Class InpatientChartsTests
 
-    ' An admitted patient of the test doctor; returns PT_NO and the new IP_NO (derived from PT_NO).
-    Private Function Admit(ByVal name As String, ByRef ipNo As String) As Long
-        Dim ptNo As Long = NewPatient(name, "F")
-        ipNo = "C" & ptNo
-        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code, bdc_no) VALUES (@p0, @p1, '2024-05-02 08:30', 'TDR1', 'TD1', 'B-7')", ipNo, ptNo)
-        Return ptNo
-    End Function
-
     <Fact>
     Public Sub InfusionTransfusionListsTheAdmissionsInfusionsWithOrWithoutIpNo()
-        Dim ipNo As String = Nothing
-        Dim ptNo As Long = Admit("ann infusion", ipNo)
-        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code) VALUES (@p0, @p1, '2023-01-01 08:00', 'TDR1', 'TD1')", "O" & ptNo, ptNo)
+        Dim ptNo As Long = NewPatient("ann infusion", "F")
+        Dim ipNo As String = Admit(ptNo, "C", "2024-05-02 08:30", "B-7")
+        Admit(ptNo, "O", "2023-01-01 08:00")
         Sql("INSERT INTO users (us_code, us_name) VALUES ('TNU1', 'nurse nora') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO infusion_transfusion (ip_no, itemlist, do_code, starttime, endtime, us_code) VALUES (@p0, 'Normal Saline 500 ml', 'TDR1', '2024-05-02 09:15', '2024-05-02 13:45', 'TNU1'), (@p0, 'Packed Red Cells 1 unit', 'TDR1', '2024-05-03 22:00', NULL, 'TNU1')", ipNo)
         Dim client As HttpClient = SignedInClient()
@@ -30,8 +22,8 @@ Public Class InpatientChartsTests
 
     <Fact>
     Public Sub DoctorsOrdersShowsEachConsultationsInvestigationsAndMedicines()
-        Dim ipNo As String = Nothing
-        Dim ptNo As Long = Admit("olga orders", ipNo)
+        Dim ptNo As Long = NewPatient("olga orders", "F")
+        Dim ipNo As String = Admit(ptNo, "C", "2024-05-02 08:30", "B-7")
         Sql("INSERT INTO medicine (itemcode, genericname, medicinename) VALUES ('TPCM', 'paracetamol', 'calpol') ON CONFLICT DO NOTHING")
         Dim firstKey As Long = CLng(Sql("INSERT INTO ip_consultation (ip_no, vsd_date, do_code, othrinvestigation) VALUES (@p0, '2024-05-02 10:00', 'TDR1', 'chest x-ray if febrile') RETURNING opn_key", ipNo))
         Dim secondKey As Long = CLng(Sql("INSERT INTO ip_consultation (ip_no, vsd_date, do_code, advice) VALUES (@p0, '2024-05-04 11:00', 'TDR1', 'plenty of fluids') RETURNING opn_key", ipNo))
@@ -56,8 +48,8 @@ Public Class InpatientChartsTests
 
     <Fact>
     Public Sub VitalSignsListsTheReadingsInTheSettingsTemperatureUnit()
-        Dim ipNo As String = Nothing
-        Dim ptNo As Long = Admit("vera vitals", ipNo)
+        Dim ptNo As Long = NewPatient("vera vitals", "F")
+        Dim ipNo As String = Admit(ptNo, "C", "2024-05-02 08:30", "B-7")
         Sql("INSERT INTO vitals (ip_no, vtd_date, sbp, dbp, pulse, temperature, bowelwash) VALUES (@p0, '2024-05-02 09:05', 128, 84, 76, 38.5, 'washed twice'), (@p0, '2024-05-02 21:40', 117, 73, 69, 37.2, NULL)", ipNo)
         Dim client As HttpClient = SignedInClient()
         Dim query As String = "FormName=VitalSigns&IP_NO=" & ipNo & "&PT_NO=" & ptNo
@@ -86,8 +78,8 @@ Public Class InpatientChartsTests
 
     <Fact>
     Public Sub InitialAssessmentShowsTheAdmissionAssessment()
-        Dim ipNo As String = Nothing
-        Dim ptNo As Long = Admit("ida assessment", ipNo)
+        Dim ptNo As Long = NewPatient("ida assessment", "F")
+        Dim ipNo As String = Admit(ptNo, "C", "2024-05-02 08:30", "B-7")
         Sql("INSERT INTO users (us_code, us_name) VALUES ('TNU2', 'nurse nell') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO initial_assessment (ip_no, nac_type, admissiondiagonisedesc, nac_ambstatus, nac_allergy, nac_orddocode, nac_vulner, nan_bradenscore, nan_painscore, nan_comascore, nac_nutritype, nac_nutricat, nac_nutricatrem, nac_vitals, nac_fluidbal, us_code) VALUES (@p0, 'admission', 'acute appendicitis', 'Walking', 'penicillin', 'TDR1', 'Elderly|Bedridden|Confused', 18, 3, 15, 'Oral', 'Normal', 'soft diet', '4 hourly', 'strict', 'TNU2')", ipNo)
 

@@ -1,11 +1,5 @@
 Public Class InpatientRecordTests
 
-    ' Admits the patient under the test doctor on bed B1; returns the IP_NO, "I" and the PT_NO.
-    Private Function Admit(ByVal ptNo As Long) As String
-        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code, bdc_no) VALUES (@p0, @p1, '2024-05-02 09:30', 'TDR1', 'TD1', 'B1')", "I" & ptNo, ptNo)
-        Return "I" & ptNo
-    End Function
-
     Private Sub AddDiagnoses(ByVal ipNo As String)
         Sql("INSERT INTO icd (icd_code, icc_desc) VALUES ('K35', 'acute appendicitis'), ('K37', 'unspecified appendicitis') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO ip_diagnosis (ip_no, icd_code, icd_type) VALUES (@p0, 'K37', 1), (@p0, 'K35', 2)", ipNo)
@@ -14,7 +8,7 @@ Public Class InpatientRecordTests
     <Fact>
     Public Sub AdmissionShowsTheAdmissionWithItsDischargeDiagnosis()
         Dim ptNo As Long = NewPatient("anna admitted", "F")
-        Dim ipNo As String = Admit(ptNo)
+        Dim ipNo As String = Admit(ptNo, "I", "2024-05-02 09:30", "B1")
         Sql("UPDATE admission SET roomtype = 'semi private', iprefdoctor = 'dr rao', disstatus = 'Recovered' WHERE ip_no = @p0", ipNo)
         AddDiagnoses(ipNo)
 
@@ -32,7 +26,7 @@ Public Class InpatientRecordTests
     <Fact>
     Public Sub NursingNoteListsTheNotes()
         Dim ptNo As Long = NewPatient("nina nursed", "F")
-        Dim ipNo As String = Admit(ptNo)
+        Dim ipNo As String = Admit(ptNo, "I", "2024-05-02 09:30", "B1")
         Sql("INSERT INTO users (us_code, us_name) VALUES ('TN1', 'nurse joy') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO nursing_note (ip_no, nursingnote_date, planof_action, nursing_note, us_code) VALUES (@p0, '2024-05-02 10:15', 'watch pain', 'settled well', 'TN1'), (@p0, '2024-05-03 18:40', 'mobilise', 'walked in ward', 'TN1')", ipNo)
 
@@ -49,7 +43,7 @@ Public Class InpatientRecordTests
     <Fact>
     Public Sub HistoryShowsTheSummaryWithItsVitals()
         Dim ptNo As Long = NewPatient("henry history", "M")
-        Dim ipNo As String = Admit(ptNo)
+        Dim ipNo As String = Admit(ptNo, "I", "2024-05-02 09:30", "B1")
         Sql("INSERT INTO admission_history (ip_no, complaints, ahn_pulse, ahn_sbp, ahn_dbp, ahn_temprature, ahc_diet, ahn_cost, do_code) VALUES (@p0, 'pain in the belly', 88, 120, 80, 37.5, 'nil by mouth', 5000, 'TDR1')", ipNo)
 
         Dim html As String = GetPage(SignedInClient(), "FormName=History&PT_NO=" & ptNo & "&IP_NO=" & ipNo)
@@ -63,7 +57,7 @@ Public Class InpatientRecordTests
     <Fact>
     Public Sub GastroHistoryShowsSectionsVitalsAndBothDiagnoses()
         Dim ptNo As Long = NewPatient("greta gastro", "F")
-        Dim ipNo As String = Admit(ptNo)
+        Dim ipNo As String = Admit(ptNo, "I", "2024-05-02 09:30", "B1")
         Sql("INSERT INTO admission_history (ip_no, complaints, diagnosis, ahc_vitalsign, ahc_plan, do_code) VALUES (@p0, 'vomiting blood', 'bleeding ulcer likely', 'hourly', 'endoscopy', 'TDR1')", ipNo)
         Sql("INSERT INTO vitals (ip_no, vtd_date, sbp, dbp, pulse, temperature) VALUES (@p0, '2024-05-02 09:40', 100, 60, 112, 36.8)", ipNo)
         AddDiagnoses(ipNo)
@@ -82,7 +76,7 @@ Public Class InpatientRecordTests
     Public Sub InpatientHeaderIsFoundFromThePatientNumberAlone()
         Dim ptNo As Long = NewPatient("paul header", "M")
         Sql("UPDATE patient SET region = 'north' WHERE pt_no = @p0", ptNo)
-        Admit(ptNo)
+        Admit(ptNo, "I", "2024-05-02 09:30", "B1")
 
         Dim html As String = GetPage(SignedInClient(), "FormName=NursingNote&PT_NO=" & ptNo)
 

@@ -21,7 +21,7 @@ Public Class OperationNotesTests
         AddSurgeons(ot)
         Sql("INSERT INTO operation_implant (otnote_code, implant_desc, sizes, totalno) VALUES (@p0, 'titanium clip', '5 mm', 3)", ot)
         Sql("INSERT INTO operation_image (otnote_code, phy_desc, filename) VALUES (@p0, 'laparoscopy', 'view1.png')", ot)
-        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code, bdc_no) VALUES (@p0, @p1, '2024-05-05 09:00', 'TDR1', 'TD1', @p2)", "O" & ptNo, ptNo, "BED-" & ptNo)
+        Admit(ptNo, "O", "2024-05-05 09:00", "BED-" & ptNo)
         Dim image As Byte() = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "OperationImage.png"))
         Dim patientFolder As String = Path.Combine(SrcFolder, "OTImages", ptNo.ToString())
         Directory.CreateDirectory(Path.Combine(patientFolder, "laparoscopy"))

@@ -42,4 +42,10 @@ Module Site
         Sql("INSERT INTO doctor VALUES ('TDR1', 'test doctor', 'MD', 'TD1') ON CONFLICT DO NOTHING")
         Return CLng(Sql("INSERT INTO patient (ptc_ptname, ptc_sex, ptn_yearage) VALUES (@p0, @p1, 40) RETURNING pt_no", name, sex))
     End Function
+
+    ' Admits the patient under the test doctor; returns the IP_NO, the prefix and the PT_NO.
+    Public Function Admit(ByVal ptNo As Long, ByVal prefix As String, ByVal admitDate As String, Optional ByVal bedNo As String = Nothing) As String
+        Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code, bdc_no) VALUES (@p0, @p1, CAST(@p2 AS timestamp), 'TDR1', 'TD1', @p3)", prefix & ptNo, ptNo, admitDate, If(bedNo, CObj(DBNull.Value)))
+        Return prefix & ptNo
+    End Function
 End Module
