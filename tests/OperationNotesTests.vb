@@ -50,6 +50,7 @@ Public Class OperationNotesTests
     <Fact>
     Public Sub GiNoteShowsProceduresAndTypeOfOperation()
         Dim ptNo As Long = NewPatient("gita gastro", "F")
+        Sql("UPDATE patient SET ptc_loadd1 = 'lo line one', ptc_loadd2 = 'lo line two' WHERE pt_no = @p0", ptNo)
         Dim ot As Long = NewNote(ptNo, "2024-06-07 10:00", "reflux disease")
         Sql("INSERT INTO operation_procedure (otnote_code, procedurename) VALUES (@p0, 'fundoplication'), (@p0, 'hiatus repair')", ot)
         Sql("INSERT INTO operation_type (otnote_code, operationtype) VALUES (@p0, 'elective')", ot)
@@ -57,6 +58,7 @@ Public Class OperationNotesTests
         Dim html As String = GetPage(SignedInClient(), "FormName=OperationNotes&PageFor=GI&mode=OP&PT_NO=" & ptNo & "&OT_CODE=" & ot)
 
         Assert.Contains("Gita Gastro", html)
+        Assert.Contains("<strong>lo line two</strong>", html)
         Assert.Contains("reflux disease", html)
         Assert.Contains("fundoplication,hiatus repair", html)
         Assert.Contains("Type of Operation</span> : elective", html)
