@@ -45,7 +45,7 @@ Partial Class PR_CallFroms
                 strReturn &= "<tr>"
                 strReturn &= "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                 If (Not IsDBNull(dtPatientName.Rows(0)("PatientName"))) Then
-                    strReturn &= "<td width='37%' class='PatientDetails'><strong>" & StrConv(dtPatientName.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase) & "</strong></td>"
+                    strReturn &= "<td width='37%' class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(StrConv(dtPatientName.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)) & "</strong></td>"
                 Else
                     strReturn &= "<td width='37%'><strong></strong></td>"
                 End If
@@ -64,7 +64,7 @@ Partial Class PR_CallFroms
                 Dim adds As String = ""
                 If dt_ret.Rows.Count > 0 Then
                     If Not IsDBNull(dt_ret.Rows(0)("address1")) Then
-                        strReturn &= " <td class='PatientDetails'><strong>" & dt_ret.Rows(0)("address1") & "</strong></td>"
+                        strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt_ret.Rows(0)("address1")) & "</strong></td>"
                     End If
                 Else
                     strReturn &= " <td><strong></strong></td>"
@@ -82,7 +82,7 @@ Partial Class PR_CallFroms
                 strReturn &= "<td bgcolor='#F5F5F5' class='style1'></td>"
                 If dt_ret.Rows.Count > 0 Then
                     If Not IsDBNull(dt_ret.Rows(0)("address2")) Then
-                        strReturn &= "<td class='PatientDetails'><strong>" & dt_ret.Rows(0)("address2") & IIf(dt_ret.Rows(0)("address3") = "", "", "," & dt_ret.Rows(0)("address3")) & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt_ret.Rows(0)("address2") & IIf(dt_ret.Rows(0)("address3").ToString = "", "", "," & dt_ret.Rows(0)("address3"))) & "</strong></td>"
                     End If
                 Else
                     strReturn &= "<td><strong></strong></td>"
@@ -124,7 +124,7 @@ Partial Class PR_CallFroms
                     strReturn &= "<tr>"
                     strReturn &= "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                     If (Not IsDBNull(dt.Rows(0)("PatientName"))) Then
-                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & StrConv(dt.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase) & "</strong></td>"
+                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(StrConv(dt.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)) & "</strong></td>"
                     Else
                         strReturn &= "<td width='37%'><strong></strong></td>"
                     End If
@@ -139,7 +139,7 @@ Partial Class PR_CallFroms
                     strReturn &= " <tr>"
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                     If (Not IsDBNull(dt.Rows(0)("address1"))) Then
-                        strReturn &= " <td class='PatientDetails'><strong>" & dt.Rows(0)("address1") & "</strong></td>"
+                        strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt.Rows(0)("address1")) & "</strong></td>"
                     Else
                         strReturn &= " <td><strong></strong></td>"
                     End If
@@ -157,7 +157,7 @@ Partial Class PR_CallFroms
                     strReturn &= " <tr>"
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'></td>"
                     If (Not IsDBNull(dt.Rows(0)("address2"))) Then
-                        strReturn &= "<td class='PatientDetails'><strong>" & dt.Rows(0)("address2") & IIf(dt.Rows(0)("address3") = "", "", "," & dt.Rows(0)("address3")) & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt.Rows(0)("address2") & IIf(dt.Rows(0)("address3").ToString = "", "", "," & dt.Rows(0)("address3"))) & "</strong></td>"
                     Else
                         strReturn &= "<td><strong></strong></td>"
                     End If
@@ -175,7 +175,7 @@ Partial Class PR_CallFroms
 
                     strReturn &= "<tr>"
                     strReturn &= "<td bgcolor='#F5F5F5'>Region</td>"
-                    strReturn &= "<td class='PatientDetails'><strong>" & IIf(IsDBNull(tmpDt.Rows(0)("REGION")) = True, "", tmpDt.Rows(0)("REGION")) & "</strong></td>"
+                    strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tmpDt.Rows(0)("REGION")) = True, "", tmpDt.Rows(0)("REGION"))) & "</strong></td>"
                     strReturn &= "<td bgcolor='#F5F5F5'></td>"
                     strReturn &= "<td><strong></strong></td>"
                     strReturn &= "</tr>"
@@ -237,7 +237,7 @@ Partial Class PR_CallFroms
                     strReturn &= "<tr>"
                     strReturn &= "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                     If (Not IsDBNull(dtPat.Rows(0)("PTC_PTNAME"))) Then
-                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & StrConv(dtPat.Rows(0)("PTC_PTNAME").ToString(), VbStrConv.ProperCase) & "</strong></td>"
+                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(StrConv(dtPat.Rows(0)("PTC_PTNAME").ToString(), VbStrConv.ProperCase)) & "</strong></td>"
                     Else
                         strReturn &= "<td width='37%'><strong></strong></td>"
                     End If
@@ -253,7 +253,7 @@ Partial Class PR_CallFroms
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                     If (Not IsDBNull(dtPat.Rows(0)("PTC_PRADD1"))) Then
 
-                        strReturn &= " <td class='PatientDetails'><strong>" & dtPat.Rows(0)("PTC_PRADD1") & "</strong></td>"
+                        strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dtPat.Rows(0)("PTC_PRADD1")) & "</strong></td>"
 
                     Else
                         strReturn &= " <td><strong></strong></td>"
@@ -282,14 +282,14 @@ Partial Class PR_CallFroms
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'></td>"
 
                     If (Not IsDBNull(dtPat.Rows(0)("PTC_PRADD2"))) Then
-                        strReturn &= "<td class='PatientDetails'><strong>" & dtPat.Rows(0)("PTC_PRADD2") & IIf(dtPat.Rows(0)("PTC_PRADD3") = "", "", "," & dtPat.Rows(0)("PTC_PRADD3")) & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dtPat.Rows(0)("PTC_PRADD2") & IIf(dtPat.Rows(0)("PTC_PRADD3").ToString = "", "", "," & dtPat.Rows(0)("PTC_PRADD3"))) & "</strong></td>"
                     Else
                         strReturn &= "<td><strong></strong></td>"
                     End If
 
                     strReturn &= "<td bgcolor='#F5F5F5'>Mobile Number</td>"
                     If (Not IsDBNull(dtPat.Rows(0)("PTC_KINCONTACTNO"))) Then
-                        strReturn &= " <td class='PatientDetails'><strong>" & dtPat.Rows(0)("PTC_KINCONTACTNO") & "</strong></td>"
+                        strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dtPat.Rows(0)("PTC_KINCONTACTNO")) & "</strong></td>"
                     Else
                         strReturn &= " <td><strong></strong></td>"
                     End If
@@ -334,7 +334,7 @@ Partial Class PR_CallFroms
                     strReturn &= "<tr>"
                     strReturn &= "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                     If (Not IsDBNull(dt.Rows(0)("PatientName"))) Then
-                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & StrConv(dt.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase) & "</strong></td>"
+                        strReturn &= "<td width='37%' class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(StrConv(dt.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)) & "</strong></td>"
                     Else
                         strReturn &= "<td width='37%'><strong></strong></td>"
                     End If
@@ -350,7 +350,7 @@ Partial Class PR_CallFroms
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                     If (Not IsDBNull(dt.Rows(0)("address1"))) Then
 
-                        strReturn &= " <td class='PatientDetails'><strong>" & dt.Rows(0)("address1") & "</strong></td>"
+                        strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt.Rows(0)("address1")) & "</strong></td>"
 
                     Else
                         strReturn &= " <td><strong></strong></td>"
@@ -372,7 +372,7 @@ Partial Class PR_CallFroms
                     strReturn &= " <tr>"
                     strReturn &= "<td bgcolor='#F5F5F5' class='style1'></td>"
                     If (Not IsDBNull(dt.Rows(0)("address2"))) Then
-                        strReturn &= "<td class='PatientDetails'><strong>" & dt.Rows(0)("address2") & IIf(IsDBNull(dt.Rows(0)("address3")), "", dt.Rows(0)("address3")) & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt.Rows(0)("address2") & IIf(IsDBNull(dt.Rows(0)("address3")), "", dt.Rows(0)("address3"))) & "</strong></td>"
                     Else
                         strReturn &= "<td><strong></strong></td>"
                     End If

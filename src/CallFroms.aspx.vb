@@ -429,7 +429,7 @@ Partial Class PR_CallFroms
                 AssStrBuild.AppendLine("Nutritional&nbsp;Assessment&nbsp;")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td  colspan='4' style='width:1%;text-align:left;padding-top:10px;padding-bottom:10px;'>")
-                If Not IsDBNull(IpasDt.Rows(0).Item("NAN_COMASCORE")) Then
+                If Not IsDBNull(IpasDt.Rows(0).Item("NAC_NUTRITYPE")) Then
                     ' The three nutrition parts are joined with " - ". Any DBNull part renders
                     ' empty, so an absent remark still leaves a trailing " - ".
                     Dim strtage As String = "<font color='red'>&nbsp;:  </font> &nbsp;" & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRITYPE").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICAT").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICATREM").ToString.Trim)

@@ -64,7 +64,7 @@ Partial Class PR_CallFroms
                 Pageindex = Val(Request("SLNO"))
             End If
             dtPatientEMR = objIPConsultBLL.EMR_IPAdmitList(Request("IP_NO").ToString, "", "", Pageindex)
-            dtPatientEMR = dtPatientEMR.Select("", "VSD_DATE desc").CopyToDataTable
+            If dtPatientEMR.Rows.Count > 0 Then dtPatientEMR = dtPatientEMR.Select("", "VSD_DATE desc").CopyToDataTable
             dtViewVisits = dtPatientEMR.DefaultView
             dtViewVisits.Sort = "VSD_DATE desc"
 
@@ -171,6 +171,7 @@ Partial Class PR_CallFroms
                     Dim dtMultiDosage As New DataTable
                     Dim sAdvice As String = ""
 
+                    dtPrescription = New DataTable
                     If Val(drFilter("OPN_KEY")) > 0 Then
                         dtPrescription = oIPMedicineRequestBLL.GetMedicineRequestDisplay(drFilter("OPN_KEY"), "", False)
                         dtMultiDosage = oIPPrescriptionBLL.LoadMultiDosage(drFilter("OPN_KEY"), Request("IP_NO"))

@@ -230,7 +230,7 @@ Partial Public Class PR_CallFroms
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("PREOPER")) Then
                     If OTDataTable.Rows.Item(0).Item("PREOPER").trim <> "" Then
                         html = html.Replace("[Head PreOperativeDiag]", "<span class='SubHeadStyle'>Preoperative Diagnosis</span>")
-                        html = html.Replace("[PreOperativeDiag]", CType(OTDataTable.Rows.Item(0).Item("PREOPER"), String))
+                        html = html.Replace("[PreOperativeDiag]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("PREOPER"), String)))
                     Else
                         html = html.Replace("[Head PreOperativeDiag]", "")
                         html = html.Replace("[PreOperativeDiag]", "")
@@ -245,7 +245,7 @@ Partial Public Class PR_CallFroms
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("POSTOPER")) Then
                     If OTDataTable.Rows.Item(0).Item("POSTOPER").trim <> "" Then
                         html = html.Replace("[Head PostOperativeDiag]", "<span class='SubHeadStyle'>Postoperative Diagnosis</span>")
-                        html = html.Replace("[PostOperativeDiag]", CType(OTDataTable.Rows.Item(0).Item("POSTOPER"), String))
+                        html = html.Replace("[PostOperativeDiag]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("POSTOPER"), String)))
 
                     Else
                         html = html.Replace("[Head PostOperativeDiag]", "")
@@ -280,13 +280,13 @@ Partial Public Class PR_CallFroms
                 End If
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("Intra_desc")) Then
                     html = html.Replace("[Head IntraOperative]", "<span class='SubHeadStyle'>Intra Operative Investigations</span>")
-                    html = html.Replace("[IntraOperative]", CType(OTDataTable.Rows.Item(0).Item("Intra_desc"), String))
+                    html = html.Replace("[IntraOperative]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("Intra_desc"), String)))
                 Else
                     html = html.Replace("[Head IntraOperative]", "")
                     html = html.Replace("[IntraOperative]", "")
                     RunScript("$('#TblIntraOperative').hide();", True)
                 End If
-                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("ESTBLOODLOSS")) And Val(OTDataTable.Rows.Item(0).Item("ESTBLOODLOSS")) <> "0.00" Then
+                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("ESTBLOODLOSS")) AndAlso Val(OTDataTable.Rows.Item(0).Item("ESTBLOODLOSS")) <> "0.00" Then
                     html = html.Replace("[Head Estimated Blood Loss]", "<span class='SubHeadStyle'>Estimated Blood Loss</span>")
                     html = html.Replace("[Estimated Blood Loss]", CType(OTDataTable.Rows.Item(0).Item("ESTBLOODLOSS"), String))
                 Else
@@ -294,7 +294,7 @@ Partial Public Class PR_CallFroms
                     html = html.Replace("[Estimated Blood Loss]", "")
                     RunScript("$('#TablEstimatedbloodloss').hide();", True)
                 End If
-                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("BLOODTRUNITS")) And Val(OTDataTable.Rows.Item(0).Item("BLOODTRUNITS")) <> "0.00" Then
+                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("BLOODTRUNITS")) AndAlso Val(OTDataTable.Rows.Item(0).Item("BLOODTRUNITS")) <> "0.00" Then
                     html = html.Replace("[Head No of Units]", "<span class='SubHeadStyle'>No of Units Transfused</span>")
                     html = html.Replace("[NoofUnitsTransfused]", CType(OTDataTable.Rows.Item(0).Item("BLOODTRUNITS"), String))
                 Else
@@ -316,7 +316,7 @@ Partial Public Class PR_CallFroms
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("OPRPROCEDURE")) Then
                     If OTDataTable.Rows.Item(0).Item("OPRPROCEDURE").trim <> "" Then
                         html = html.Replace("[Head OperativeProcedure]", "<span class='SubHeadStyle'>Operative Procedure</span>")
-                        html = html.Replace("[OperativeProcedure]", CType(OTDataTable.Rows.Item(0).Item("OPRPROCEDURE"), String))
+                        html = html.Replace("[OperativeProcedure]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("OPRPROCEDURE"), String)))
                     Else
                         html = html.Replace("[Head OperativeProcedure]", "")
                         html = html.Replace("[OperativeProcedure]", "")
@@ -331,7 +331,7 @@ Partial Public Class PR_CallFroms
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("OPER_FINDINGS")) Then
                     If OTDataTable.Rows.Item(0).Item("OPER_FINDINGS").trim <> "" Then
                         html = html.Replace("[Head Operative Findings]", "<span class='SubHeadStyle'>Operative Findings</span>")
-                        html = html.Replace("[Operative Findings]", CType(OTDataTable.Rows.Item(0).Item("OPER_FINDINGS"), String))
+                        html = html.Replace("[Operative Findings]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("OPER_FINDINGS"), String)))
                     Else
                         html = html.Replace("[Head Operative Findings]", "")
                         html = html.Replace("[Operative Findings]", "")
@@ -344,7 +344,7 @@ Partial Public Class PR_CallFroms
                 End If
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("Speci_desc")) Then
                     html = html.Replace("[Head Specimens]", "<span class='SubHeadStyle'>Specimens</span> ")
-                    html = html.Replace("[Specimen]", CType(OTDataTable.Rows.Item(0).Item("Speci_desc"), String))
+                    html = html.Replace("[Specimen]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("Speci_desc"), String)))
                 Else
                     html = html.Replace("[Head Specimens]", "")
                     html = html.Replace("[Specimen]", "")
@@ -359,7 +359,7 @@ Partial Public Class PR_CallFroms
                     html = html.Replace("[Com]", "")
                     html = html.Replace("[Drain Type]", "")
                 End If
-                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("drain_no")) And Val(OTDataTable.Rows.Item(0).Item("drain_no")) <> "0.00" Then
+                If Not IsDBNull(OTDataTable.Rows.Item(0).Item("drain_no")) AndAlso Val(OTDataTable.Rows.Item(0).Item("drain_no")) <> "0.00" Then
                     html = html.Replace("[Head No of Drains]", "No of Drains")
                     html = html.Replace("[Colun]", ":")
                     html = html.Replace("[No of Drains]", CType(OTDataTable.Rows.Item(0).Item("drain_no"), String))
@@ -368,7 +368,7 @@ Partial Public Class PR_CallFroms
                     html = html.Replace("[Colun]", "")
                     html = html.Replace("[No of Drains]", "")
                 End If
-                If IsDBNull(OTDataTable.Rows.Item(0).Item("draintype_desc")) And Val(OTDataTable.Rows.Item(0).Item("drain_no")) = " 0.00" Then
+                If IsDBNull(OTDataTable.Rows.Item(0).Item("draintype_desc")) And Val(OTDataTable.Rows.Item(0).Item("drain_no").ToString) = " 0.00" Then
                     RunScript("$('#TblDrains').hide();", True)
                     RunScript("$('#TblDrainshead').hide();", True)
                 End If
@@ -427,7 +427,7 @@ Partial Public Class PR_CallFroms
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("Remarks")) Then
                     If OTDataTable.Rows.Item(0).Item("Remarks").trim <> "" Then
                         html = html.Replace("[Head Remarks]", "<span class='SubHeadStyle'>Remarks</span>")
-                        html = html.Replace("[Remarks]", CType(OTDataTable.Rows.Item(0).Item("Remarks"), String))
+                        html = html.Replace("[Remarks]", Server.HtmlEncode(CType(OTDataTable.Rows.Item(0).Item("Remarks"), String)))
                     Else
                         html = html.Replace("[Head Remarks]", "")
                         html = html.Replace("[Remarks]", "")

@@ -110,7 +110,7 @@ Partial Class PR_CallFroms
                             ' IIf evaluates both of its branches before choosing one. Any
                             ' expression placed in either branch therefore always runs, whatever
                             ' the condition.
-                            HTML += "<td class='PatientDetails'><strong>" & Server.HtmlEncode(CStr(ptInfo.Rows(0)("PTC_LOADD2") & IIf(ptInfo.Rows(0)("PTC_LOADD3") = "", "", "," & ptInfo.Rows(0)("PTC_LOADD3")))) & "</strong></td>"
+                            HTML += "<td class='PatientDetails'><strong>" & Server.HtmlEncode(CStr(ptInfo.Rows(0)("PTC_LOADD2") & IIf(ptInfo.Rows(0)("PTC_LOADD3").ToString = "", "", "," & ptInfo.Rows(0)("PTC_LOADD3")))) & "</strong></td>"
                         ElseIf Not IsDBNull(ptInfo.Rows(0)("PTC_LOADD3")) Then
                             HTML += "<td class='PatientDetails'><strong>" & Server.HtmlEncode(CStr(IIf(ptInfo.Rows(0)("PTC_LOADD3") = "", "", ptInfo.Rows(0)("PTC_LOADD3")))) & "</strong></td>"
                         Else

@@ -93,7 +93,7 @@ Partial Public Class PR_CallFroms
                 dtAdmitDetail = ipDetails.GetPatientDataForAdmissionPrint(PatientAdmissionDt.Rows(0)("IP_NO").ToString)
                 If dtAdmitDetail.Rows.Count > 0 Then
                     strHTML = strHTML.Replace("[PatientID]", Server.HtmlEncode(Request("Pt_No")))
-                    strHTML = strHTML.Replace("[PatientName]", StrConv(dtAdmitDetail.Rows(0)("PatientName").ToString, VbStrConv.ProperCase))
+                    strHTML = strHTML.Replace("[PatientName]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PatientName").ToString, VbStrConv.ProperCase)))
                     strHTML = strHTML.Replace("[Gender]", dtAdmitDetail.Rows(0)("PTC_SEX"))
                     If IsDBNull(dtAdmitDetail.Rows(0)("PTD_DOB")) Then
                         strHTML = strHTML.Replace("[DobAge]", "")
@@ -113,22 +113,22 @@ Partial Public Class PR_CallFroms
                     strHTML = strHTML.Replace("[PatientType]", StrConv(dtAdmitDetail.Rows(0)("PTC_DESC").ToString, VbStrConv.ProperCase))
 
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOADD1")) Then
-                        strHTML = strHTML.Replace("[Address1]", StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD1").ToString, VbStrConv.ProperCase))
+                        strHTML = strHTML.Replace("[Address1]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD1").ToString, VbStrConv.ProperCase)))
                     Else
                         strHTML = strHTML.Replace("[Address1]", dtAdmitDetail.Rows(0)("PTC_LOADD1").ToString)
                     End If
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOADD2")) Then
-                        strHTML = strHTML.Replace("[Address2]", StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD2").ToString, VbStrConv.ProperCase))
+                        strHTML = strHTML.Replace("[Address2]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD2").ToString, VbStrConv.ProperCase)))
                     Else
                         strHTML = strHTML.Replace("[Address2]", dtAdmitDetail.Rows(0)("PTC_LOADD2").ToString)
                     End If
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOADD3")) Then
-                        strHTML = strHTML.Replace("[Address3]", StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD3").ToString, VbStrConv.ProperCase))
+                        strHTML = strHTML.Replace("[Address3]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD3").ToString, VbStrConv.ProperCase)))
                     Else
                         strHTML = strHTML.Replace("[Address3]", dtAdmitDetail.Rows(0)("PTC_LOADD3").ToString)
                     End If
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOADD4")) Then
-                        strHTML = strHTML.Replace("[Address4]", StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD4").ToString, VbStrConv.ProperCase))
+                        strHTML = strHTML.Replace("[Address4]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PTC_LOADD4").ToString, VbStrConv.ProperCase)))
                     Else
                         strHTML = strHTML.Replace("[Address4]", dtAdmitDetail.Rows(0)("PTC_LOADD4").ToString)
                     End If

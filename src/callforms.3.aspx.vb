@@ -232,7 +232,7 @@ Partial Class PR_CallFroms
                 'Pre Operative Diagnosis
                 If Not IsDBNull(dtBookedOperations.Rows(0)("PREOPER")) Then
                     htmlcontent = htmlcontent.Replace("[Head PreOperativeDiag]", "<span class='SubHeadStyle'>Pre Operative Diagnosis</span>")
-                    htmlcontent = htmlcontent.Replace("[PreOperativeDiag]", dtBookedOperations.Rows(0)("PREOPER"))
+                    htmlcontent = htmlcontent.Replace("[PreOperativeDiag]", Server.HtmlEncode(dtBookedOperations.Rows(0)("PREOPER")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head PreOperativeDiag]", "")
                     htmlcontent = htmlcontent.Replace("[PreOperativeDiag]", "")
@@ -242,7 +242,7 @@ Partial Class PR_CallFroms
                 'Post Operative Diagnosis
                 If Not IsDBNull(dtBookedOperations.Rows(0)("POSTOPER")) Then
                     htmlcontent = htmlcontent.Replace("[Head PostOperativeDiag]", "<span class='SubHeadStyle'>Post Operative Diagnosis</span>")
-                    htmlcontent = htmlcontent.Replace("[PostOperativeDiag]", dtBookedOperations.Rows(0)("POSTOPER"))
+                    htmlcontent = htmlcontent.Replace("[PostOperativeDiag]", Server.HtmlEncode(dtBookedOperations.Rows(0)("POSTOPER")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head PostOperativeDiag]", "")
                     htmlcontent = htmlcontent.Replace("[PostOperativeDiag]", "")
@@ -252,7 +252,7 @@ Partial Class PR_CallFroms
                 'Post Operative Instructions
                 If Not IsDBNull(dtBookedOperations.Rows(0)("ONC_POSTOPINSTRUCTIONS")) Then
                     htmlcontent = htmlcontent.Replace("[Head PostOperativeInstruct]", "<span class='SubHeadStyle'>Post Operative Instructions</span>")
-                    htmlcontent = htmlcontent.Replace("[PostOperativeInstruct]", dtBookedOperations.Rows(0)("ONC_POSTOPINSTRUCTIONS"))
+                    htmlcontent = htmlcontent.Replace("[PostOperativeInstruct]", Server.HtmlEncode(dtBookedOperations.Rows(0)("ONC_POSTOPINSTRUCTIONS")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head PostOperativeInstruct]", "")
                     htmlcontent = htmlcontent.Replace("[PostOperativeInstruct]", "")
@@ -302,7 +302,7 @@ Partial Class PR_CallFroms
                 'IntraOperative Investigation
                 If Not IsDBNull(dtBookedOperations.Rows(0)("Intra_desc")) Then
                     htmlcontent = htmlcontent.Replace("[Head IntraOperative]", "<span class='SubHeadStyle'>Intra Operative Investigation</span>")
-                    htmlcontent = htmlcontent.Replace("[IntraOperative]", dtBookedOperations.Rows(0)("Intra_desc"))
+                    htmlcontent = htmlcontent.Replace("[IntraOperative]", Server.HtmlEncode(dtBookedOperations.Rows(0)("Intra_desc")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head IntraOperative]", "")
                     htmlcontent = htmlcontent.Replace("[IntraOperative]", "")
@@ -312,7 +312,7 @@ Partial Class PR_CallFroms
                 'Approach/Incision
                 If Not IsDBNull(dtBookedOperations.Rows(0)("APPROACHINCISION")) Then
                     htmlcontent = htmlcontent.Replace("[Head Approach/Incision]", "<span class='SubHeadStyle'>Approach/Incision</span>")
-                    htmlcontent = htmlcontent.Replace("[Approach/Incision]", dtBookedOperations.Rows(0)("APPROACHINCISION"))
+                    htmlcontent = htmlcontent.Replace("[Approach/Incision]", Server.HtmlEncode(dtBookedOperations.Rows(0)("APPROACHINCISION")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Approach/Incision]", "")
                     htmlcontent = htmlcontent.Replace("[Approach/Incision]", "")
@@ -320,7 +320,7 @@ Partial Class PR_CallFroms
                 End If
 
                 'No of Units Tranasfused
-                If Not IsDBNull(dtBookedOperations.Rows(0)("BLOODTRUNITS")) Or Not Val(dtBookedOperations.Rows(0)("BLOODTRUNITS")) = 0 Then
+                If Not IsDBNull(dtBookedOperations.Rows(0)("BLOODTRUNITS")) AndAlso Not Val(dtBookedOperations.Rows(0)("BLOODTRUNITS")) = 0 Then
                     htmlcontent = htmlcontent.Replace("[NoofUnitsTransfused]", dtBookedOperations.Rows(0)("BLOODTRUNITS"))
                 Else
                     htmlcontent = htmlcontent.Replace("[NoofUnitsTransfused]", "")
@@ -335,14 +335,14 @@ Partial Class PR_CallFroms
                 End If
 
                 'Estimated Blood Loss
-                If Not IsDBNull(dtBookedOperations.Rows(0)("ESTBLOODLOSS")) Or Not Val(dtBookedOperations.Rows(0)("ESTBLOODLOSS")) = 0 Then
+                If Not IsDBNull(dtBookedOperations.Rows(0)("ESTBLOODLOSS")) AndAlso Not Val(dtBookedOperations.Rows(0)("ESTBLOODLOSS")) = 0 Then
                     htmlcontent = htmlcontent.Replace("[Estimated Blood Loss]", dtBookedOperations.Rows(0)("ESTBLOODLOSS"))
                 Else
                     htmlcontent = htmlcontent.Replace("[Estimated Blood Loss]", "")
 
                 End If
 
-                If Val(dtBookedOperations.Rows(0)("BLOODTRUNITS")) = 0 And IsDBNull(dtBookedOperations.Rows(0)("BG_ALIAS")) And Val(dtBookedOperations.Rows(0)("ESTBLOODLOSS")) = 0 Then
+                If Val(dtBookedOperations.Rows(0)("BLOODTRUNITS").ToString) = 0 And IsDBNull(dtBookedOperations.Rows(0)("BG_ALIAS")) And Val(dtBookedOperations.Rows(0)("ESTBLOODLOSS").ToString) = 0 Then
                     RunScript("$('#TblEstimated').hide();", True)
                 End If
 
@@ -370,16 +370,16 @@ Partial Class PR_CallFroms
                 End If
 
                 If IsDBNull(dtBookedOperations.Rows(0)("Speci_desc")) And _
-                    dtBookedOperations.Rows(0)("SENTOBIOPSYYESNO") = "N" And _
-                     dtBookedOperations.Rows(0)("FROZENSECTIONYESNO") = "N" And _
-                    dtBookedOperations.Rows(0)("CULTUREYESNO") = "N" Then
+                    dtBookedOperations.Rows(0)("SENTOBIOPSYYESNO").ToString = "N" And _
+                     dtBookedOperations.Rows(0)("FROZENSECTIONYESNO").ToString = "N" And _
+                    dtBookedOperations.Rows(0)("CULTUREYESNO").ToString = "N" Then
                     RunScript("$('#TblSpecimen').hide();", True)
                 End If
 
                 'Operative Procedure
                 If Not IsDBNull(dtBookedOperations.Rows(0)("OPRPROCEDURE")) Then
                     htmlcontent = htmlcontent.Replace("[Head OperativeProcedure]", "<span class='SubHeadStyle'>Operative Procedure</span>")
-                    htmlcontent = htmlcontent.Replace("[OperativeProcedure]", dtBookedOperations.Rows(0)("OPRPROCEDURE"))
+                    htmlcontent = htmlcontent.Replace("[OperativeProcedure]", Server.HtmlEncode(dtBookedOperations.Rows(0)("OPRPROCEDURE")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head OperativeProcedure]", "")
                     htmlcontent = htmlcontent.Replace("[OperativeProcedure]", "")
@@ -389,7 +389,7 @@ Partial Class PR_CallFroms
                 'Course During Surgery
                 If Not IsDBNull(dtBookedOperations.Rows(0)("COURSESURG")) Then
                     htmlcontent = htmlcontent.Replace("[Head Course During Surgery]", "<span class='SubHeadStyle'>Course During Surgery</span>")
-                    htmlcontent = htmlcontent.Replace("[Course During Surgery]", dtBookedOperations.Rows(0)("COURSESURG"))
+                    htmlcontent = htmlcontent.Replace("[Course During Surgery]", Server.HtmlEncode(dtBookedOperations.Rows(0)("COURSESURG")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Course During Surgery]", "")
                     htmlcontent = htmlcontent.Replace("[Course During Surgery]", "")
@@ -400,13 +400,13 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(dtBookedOperations.Rows(0)("OPER_FINDINGS")) Or Not IsDBNull(dtBookedOperations.Rows(0)("Speci_desc")) Then
                     htmlcontent = htmlcontent.Replace("[Head Operative Findings]", "<span class='SubHeadStyle'>Operative Findings</span>")
                     If Not IsDBNull(dtBookedOperations.Rows(0)("OPER_FINDINGS")) Then
-                        htmlcontent = htmlcontent.Replace("[Operative Findings]", dtBookedOperations.Rows(0)("OPER_FINDINGS"))
+                        htmlcontent = htmlcontent.Replace("[Operative Findings]", Server.HtmlEncode(dtBookedOperations.Rows(0)("OPER_FINDINGS")))
                     Else
                         htmlcontent = htmlcontent.Replace("[Operative Findings]", "")
                     End If
                     If Not IsDBNull(dtBookedOperations.Rows(0)("Speci_desc")) Then
                         htmlcontent = htmlcontent.Replace("[Head Specimens]", "<strong>Specimens:</strong> ")
-                        htmlcontent = htmlcontent.Replace("[Specimen]", dtBookedOperations.Rows(0)("Speci_desc"))
+                        htmlcontent = htmlcontent.Replace("[Specimen]", Server.HtmlEncode(dtBookedOperations.Rows(0)("Speci_desc")))
                     Else
                         htmlcontent = htmlcontent.Replace("[Head Specimens]", "")
                         htmlcontent = htmlcontent.Replace("[Specimen]", "")
@@ -422,7 +422,7 @@ Partial Class PR_CallFroms
                 'Gutters
                 If Not IsDBNull(dtBookedOperations.Rows(0)("GUTTERSDN")) Then
                     htmlcontent = htmlcontent.Replace("[Head Gutters]", "<span class='SubHeadStyle'>Gutters</span>")
-                    htmlcontent = htmlcontent.Replace("[Gutters]", dtBookedOperations.Rows(0)("GUTTERSDN"))
+                    htmlcontent = htmlcontent.Replace("[Gutters]", Server.HtmlEncode(dtBookedOperations.Rows(0)("GUTTERSDN")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Gutters]", "")
                     htmlcontent = htmlcontent.Replace("[Gutters]", "")
@@ -432,7 +432,7 @@ Partial Class PR_CallFroms
                 'ACl/PCL
                 If Not IsDBNull(dtBookedOperations.Rows(0)("ACLDN")) Then
                     htmlcontent = htmlcontent.Replace("[Head ACL/PCL]", "<span class='SubHeadStyle'>ACL/PCL</span>")
-                    htmlcontent = htmlcontent.Replace("[ACL/PCL]", dtBookedOperations.Rows(0)("ACLDN"))
+                    htmlcontent = htmlcontent.Replace("[ACL/PCL]", Server.HtmlEncode(dtBookedOperations.Rows(0)("ACLDN")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head ACL/PCL]", "")
                     htmlcontent = htmlcontent.Replace("[ACL/PCL]", "")
@@ -442,7 +442,7 @@ Partial Class PR_CallFroms
                 'LateralMeniscus
                 If Not IsDBNull(dtBookedOperations.Rows(0)("LATERALMENIDN")) Then
                     htmlcontent = htmlcontent.Replace("[Head LateralMeniscus]", "<span class='SubHeadStyle'>Lateral Meniscus</span>")
-                    htmlcontent = htmlcontent.Replace("[LateralMeniscus]", dtBookedOperations.Rows(0)("LATERALMENIDN"))
+                    htmlcontent = htmlcontent.Replace("[LateralMeniscus]", Server.HtmlEncode(dtBookedOperations.Rows(0)("LATERALMENIDN")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head LateralMeniscus]", "")
                     htmlcontent = htmlcontent.Replace("[LateralMeniscus]", "")
@@ -451,7 +451,7 @@ Partial Class PR_CallFroms
 
                 'Loose Bodies
                 If Not IsDBNull(dtBookedOperations.Rows(0)("LOOSEDN")) Then
-                    htmlcontent = htmlcontent.Replace("[Loose Bodies]", dtBookedOperations.Rows(0)("LOOSEDN"))
+                    htmlcontent = htmlcontent.Replace("[Loose Bodies]", Server.HtmlEncode(dtBookedOperations.Rows(0)("LOOSEDN")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Loose Bodies]", "")
                     RunScript("$('#TblLooseBodies').hide();", True)
@@ -460,7 +460,7 @@ Partial Class PR_CallFroms
                 'Procedure Description
                 If Not IsDBNull(dtBookedOperations.Rows(0)("desc_proc")) Then
                     htmlcontent = htmlcontent.Replace("[Head Procedure Description]", "<span class='SubHeadStyle'>Procedure Description</span>")
-                    htmlcontent = htmlcontent.Replace("[Procedure Description]", dtBookedOperations.Rows(0)("desc_proc").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
+                    htmlcontent = htmlcontent.Replace("[Procedure Description]", Server.HtmlEncode(dtBookedOperations.Rows(0)("desc_proc").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Procedure Description]", "")
                     htmlcontent = htmlcontent.Replace("[Procedure Description]", "")
@@ -529,7 +529,7 @@ Partial Class PR_CallFroms
                     htmlcontent = htmlcontent.Replace("[SuturedtoSkin]", "")
                 End If
 
-                If IsDBNull(dtBookedOperations.Rows(0)("draintype_desc")) And Val(dtBookedOperations.Rows(0)("drain_no")) = 0 And dtBookedOperations.Rows(0)("SUTUREDTOSKINYESNO") = "N" Then
+                If IsDBNull(dtBookedOperations.Rows(0)("draintype_desc")) And Val(dtBookedOperations.Rows(0)("drain_no").ToString) = 0 And dtBookedOperations.Rows(0)("SUTUREDTOSKINYESNO").ToString = "N" Then
                     RunScript("$('#TblDrainType').hide();", True)
                 End If
 
@@ -675,7 +675,7 @@ Partial Class PR_CallFroms
                 End If
 
 
-                If (IsDBNull(dtBookedOperations.Rows(0)("ADMBED")) Or dtBookedOperations.Rows(0)("ADMBED") = "N") And _
+                If (IsDBNull(dtBookedOperations.Rows(0)("ADMBED")) OrElse dtBookedOperations.Rows(0)("ADMBED") = "N") And _
                      IsDBNull(dtBookedOperations.Rows(0)("rtc_desc")) Then
                     RunScript("$('#TblTransferedTo').hide();", True)
                 End If
@@ -684,7 +684,7 @@ Partial Class PR_CallFroms
                 'Remarks
                 If Not IsDBNull(dtBookedOperations.Rows(0)("Remarks")) Then
                     htmlcontent = htmlcontent.Replace("[Head Remarks]", "<span class='SubHeadStyle'>Remarks</span>")
-                    htmlcontent = htmlcontent.Replace("[Remarks]", dtBookedOperations.Rows(0)("Remarks"))
+                    htmlcontent = htmlcontent.Replace("[Remarks]", Server.HtmlEncode(dtBookedOperations.Rows(0)("Remarks")))
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Remarks]", "")
                     htmlcontent = htmlcontent.Replace("[Remarks]", "")
@@ -727,7 +727,7 @@ Partial Class PR_CallFroms
                     ObservationData.AppendLine("<td class='TableData clsOperFrequency'> " & StrConv(CStr(IIf(IsDBNull(dr("DSC_DESC")), "", dr("DSC_DESC"))), VbStrConv.ProperCase) & "</td>")
 
                     ObservationData.AppendLine("<td class='TableData clsOperRoute'>" & IIf(IsDBNull(dr("MR_DESC")), "", dr("MR_DESC")) & "</td>")
-                    ObservationData.AppendLine("<td class='TableData clsOperRemarks'>" & IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")) & "</td>")
+                    ObservationData.AppendLine("<td class='TableData clsOperRemarks'>" & Server.HtmlEncode(IIf(IsDBNull(dr("Remarks")), "", dr("Remarks"))) & "</td>")
                     ObservationData.AppendLine("<td class='TableData clsOperPeriod'>" & IIf(IsDBNull(dr("VSN_DAYS")), "", dr("VSN_DAYS")) & " " & dr("PeriodTypeDesc") & "</td>")
                     ObservationData.AppendLine("<td class='TableData clsOperQty' style='text-align:right;'>" & IIf(IsDBNull(dr("VSN_NUMBER")), "", dr("VSN_NUMBER")) & "</td>")
                     ObservationData.AppendLine("</tr>")
@@ -775,7 +775,7 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(dtBookedOperations.Rows(0)("otheradv")) Then
                     ObservationData.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
                     ObservationData.AppendLine("<tr>")
-                    ObservationData.AppendLine("<td class='TableData'><pre> " & StrConv(CStr(IIf(IsDBNull(dtBookedOperations.Rows(0)("otheradv")), "", dtBookedOperations.Rows(0)("otheradv"))), VbStrConv.ProperCase) & "</pre></td>")
+                    ObservationData.AppendLine("<td class='TableData'><pre> " & Server.HtmlEncode(StrConv(CStr(IIf(IsDBNull(dtBookedOperations.Rows(0)("otheradv")), "", dtBookedOperations.Rows(0)("otheradv"))), VbStrConv.ProperCase)) & "</pre></td>")
 
                     ObservationData.AppendLine("</tr>")
                     ObservationData.AppendLine("</table>")

@@ -151,7 +151,7 @@ Partial Public Class PR_CallFroms
                 ' Vitals are hidden only when every value is zero and BP is exactly "0/0". If SBP
                 ' and DBP are both null, BP is "" and not "0/0", so the vitals table stays
                 ' visible.
-                If Val(dt.Rows(0)("AHN_RESPIRATION")) = 0 And Val(dt.Rows(0)("AHN_PULSE")) = 0 And BP = "0/0" And Val(dt.Rows(0)("AHN_TEMPRATURE")) = 0 And Val(dt.Rows(0)("AHN_WEIGHT")) = 0 Then
+                If Val(dt.Rows(0)("AHN_RESPIRATION").ToString) = 0 And Val(dt.Rows(0)("AHN_PULSE").ToString) = 0 And BP = "0/0" And Val(dt.Rows(0)("AHN_TEMPRATURE").ToString) = 0 And Val(dt.Rows(0)("AHN_WEIGHT").ToString) = 0 Then
                     RunScript("$('#TblVitals').hide();", True)
                 End If
 

@@ -175,7 +175,7 @@ Partial Class PR_CallFroms
                         ' BR_DATE is converted to Date implicitly. A null or non-date value throws
                         ' here, and the error goes to the Catch block, which leaves the page
                         ' without its body.
-                        Dim TempFistEffd As Date = dvDailyNotes.Table.Rows(i)("BR_DATE")
+                        Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
                         ' The date is split over three cells: two-digit day, two-digit month and
                         ' two-digit year. These three cells sit above the M, E and N shift cells
                         ' for the same date.
@@ -257,7 +257,7 @@ Partial Class PR_CallFroms
                                 HeadStyle = "#F4FBE8;"
                         End Select
                         If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes.Table.Rows(i)("BR_DATE")
+                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
                             Dim dtBradCategoryScore As New DataTable
                             ' Each score lookup passes the row's visible label as the match key
                             ' together with the field name "BRN_DESC", so any change to the label
@@ -332,7 +332,7 @@ Partial Class PR_CallFroms
                     End Select
 
                     If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                        Dim TempFistEffd As Date = dvDailyNotes.Table.Rows(i)("BR_DATE")
+                        Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "dd") & "</th>")
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "MM") & "</th>")
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "yy") & "</th>")
@@ -410,7 +410,7 @@ Partial Class PR_CallFroms
                         End Select
 
                         If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes.Table.Rows(i)("BR_DATE")
+                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
 
                             dtM = New DataTable
                             ' All three shifts use the same fixed key, "Back Care & Position
@@ -508,7 +508,7 @@ Partial Class PR_CallFroms
                                 HeadStyle = "#F4FBE8;"
                         End Select
                         If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes.Table.Rows(i)("BR_DATE")
+                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
                             Dim dtBradCategoryScore As New DataTable
                             ' The intervention label is also the lookup key, used with the field
                             ' name "NUR_DESC". Changing the wording of a label changes which score

@@ -76,7 +76,7 @@ Public Class AssessmentTests
     <Fact>
     Public Sub ERAssessmentShowsThePhysicianAssessmentAndMedicinesGiven()
         Dim ptNo As Long = NewInPatient("erin emergency")
-        Sql("UPDATE patient SET ptc_pradd1 = 'pr line one', ptc_pradd2 = 'pr line two' WHERE pt_no = @p0", ptNo)
+        Sql("UPDATE patient SET ptc_pradd1 = 'pr line & one', ptc_pradd2 = 'pr line two' WHERE pt_no = @p0", ptNo)
         Dim opnKey As Long = CLng(Sql("INSERT INTO visit (pt_no, vsd_date, do_code, dep_code) VALUES (@p0, '2024-08-01 10:00', 'TDR1', 'TD1') RETURNING opn_key", ptNo))
         Sql("INSERT INTO er_physician_assessment VALUES (@p0, @p1, '2', 'Low', 'CBC normal', 'Y', 'Sinus rhythm', 'N', 'not done')", ptNo, opnKey)
         Sql("INSERT INTO er_medicine (opn_key, itemcode, dosage, route, do_code, edittime, checkedby, givenby, giventime) VALUES (@p0, 'TM1', '1 g', 'IV', 'TDR1', '2024-08-01 10:05', 'TU1', 'TU2', '2024-08-01 10:20')", opnKey)
@@ -85,6 +85,7 @@ Public Class AssessmentTests
 
         Assert.Contains("<strong>ER Assessment</strong>", html)
         Assert.Contains("Erin Emergency", html)
+        Assert.Contains("<strong>pr line &amp; one</strong>", html)
         Assert.Contains("<strong>pr line two</strong>", html)
         Assert.DoesNotContain("[AdditionalInfo]", html)
         Assert.Contains("2 Hours", html)

@@ -44,6 +44,9 @@ Public Class InpatientChartsTests
         Assert.Contains("5 Days", html)
         Assert.Contains("Stop After Course", html)
         Assert.Contains("plenty of fluids", html)
+
+        Dim withoutConsultations As String = Admit(ptNo, "E", "2024-06-01 08:30")
+        Assert.Contains("Olga Orders", GetPage(SignedInClient(), "FormName=DoctorsOrders&IP_NO=" & withoutConsultations & "&PT_NO=" & ptNo))
     End Sub
 
     <Fact>
@@ -81,7 +84,7 @@ Public Class InpatientChartsTests
         Dim ptNo As Long = NewPatient("ida assessment", "F")
         Dim ipNo As String = Admit(ptNo, "C", "2024-05-02 08:30", "B-7")
         Sql("INSERT INTO users (us_code, us_name) VALUES ('TNU2', 'nurse nell') ON CONFLICT DO NOTHING")
-        Sql("INSERT INTO initial_assessment (ip_no, nac_type, admissiondiagonisedesc, nac_ambstatus, nac_allergy, nac_orddocode, nac_vulner, nan_bradenscore, nan_painscore, nan_comascore, nac_nutritype, nac_nutricat, nac_nutricatrem, nac_vitals, nac_fluidbal, us_code) VALUES (@p0, 'admission', 'acute appendicitis', 'Walking', 'penicillin', 'TDR1', 'Elderly|Bedridden|Confused', 18, 3, 15, 'Oral', 'Normal', 'soft diet', '4 hourly', 'strict', 'TNU2')", ipNo)
+        Sql("INSERT INTO initial_assessment (ip_no, nac_type, admissiondiagonisedesc, nac_ambstatus, nac_allergy, nac_orddocode, nac_vulner, nan_bradenscore, nan_painscore, nac_nutritype, nac_nutricat, nac_nutricatrem, nac_vitals, nac_fluidbal, us_code) VALUES (@p0, 'admission', 'acute appendicitis', 'Walking', 'penicillin', 'TDR1', 'Elderly|Bedridden|Confused', 18, 3, 'Oral', 'Normal', 'soft diet', '4 hourly', 'strict', 'TNU2')", ipNo)
 
         Dim html As String = GetPage(SignedInClient(), "FormName=InitialAssessment&IP_NO=" & ipNo & "&PT_NO=" & ptNo)
 

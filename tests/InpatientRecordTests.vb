@@ -10,11 +10,13 @@ Public Class InpatientRecordTests
         Dim ptNo As Long = NewPatient("anna admitted", "F")
         Dim ipNo As String = Admit(ptNo, "I", "2024-05-02 09:30", "B1")
         Sql("UPDATE admission SET roomtype = 'semi private', iprefdoctor = 'dr rao', disstatus = 'Recovered' WHERE ip_no = @p0", ipNo)
+        Sql("UPDATE patient SET ptc_loadd1 = 'rose & crown lane' WHERE pt_no = @p0", ptNo)
         AddDiagnoses(ipNo)
 
         Dim html As String = GetPage(SignedInClient(), "FormName=Admission&PT_NO=" & ptNo & "&IP_NO=" & ipNo)
 
         Assert.Contains("Anna Admitted", html)
+        Assert.Contains("Rose &amp; Crown Lane", html)
         Assert.Contains("Semi Private", html)
         Assert.Contains("Dr Rao", html)
         Assert.Contains("02/05/2024 09:30:00 AM", html)
@@ -75,7 +77,7 @@ Public Class InpatientRecordTests
     <Fact>
     Public Sub InpatientHeaderIsFoundFromThePatientNumberAlone()
         Dim ptNo As Long = NewPatient("paul header", "M")
-        Sql("UPDATE patient SET region = 'north' WHERE pt_no = @p0", ptNo)
+        Sql("UPDATE patient SET region = 'north', ptc_loadd1 = 'rose & crown lane', ptc_loadd2 = 'east side' WHERE pt_no = @p0", ptNo)
         Admit(ptNo, "I", "2024-05-02 09:30", "B1")
 
         Dim html As String = GetPage(SignedInClient(), "FormName=NursingNote&PT_NO=" & ptNo)
@@ -83,6 +85,8 @@ Public Class InpatientRecordTests
         Assert.Contains("<strong>Paul Header</strong>", html)
         Assert.Contains("<strong>B1</strong>", html)
         Assert.Contains("<strong>north</strong>", html)
+        Assert.Contains("<strong>rose &amp; crown lane</strong>", html)
+        Assert.Contains("<strong>east side</strong>", html)
     End Sub
 
 End Class

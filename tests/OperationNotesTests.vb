@@ -19,6 +19,7 @@ Public Class OperationNotesTests
         Dim ptNo As Long = NewPatient("olga operated", "F")
         Dim ot As Long = NewNote(ptNo, "2024-05-06 08:30", "gall stones")
         AddSurgeons(ot)
+        Sql("UPDATE operation_note SET remarks = 'drain out if output < 50 ml' WHERE otnote_code = @p0", ot)
         Sql("INSERT INTO operation_implant (otnote_code, implant_desc, sizes, totalno) VALUES (@p0, 'titanium clip', '5 mm', 3)", ot)
         Sql("INSERT INTO operation_image (otnote_code, phy_desc, filename) VALUES (@p0, 'laparoscopy', 'view1.png')", ot)
         Admit(ptNo, "O", "2024-05-05 09:00", "BED-" & ptNo)
@@ -41,6 +42,7 @@ Public Class OperationNotesTests
             Assert.Contains("Prepared By : test doctor MD", op)
             Assert.Contains("BED-" & ptNo, ip)
             Assert.Contains("gall stones", ip)
+            Assert.Contains("drain out if output &lt; 50 ml", ip)
         Finally
             Sql("UPDATE hospital_settings SET webimagepath = @p0", oldPath)
             Directory.Delete(patientFolder, True)
@@ -52,6 +54,7 @@ Public Class OperationNotesTests
         Dim ptNo As Long = NewPatient("gita gastro", "F")
         Sql("UPDATE patient SET ptc_loadd1 = 'lo line one', ptc_loadd2 = 'lo line two' WHERE pt_no = @p0", ptNo)
         Dim ot As Long = NewNote(ptNo, "2024-06-07 10:00", "reflux disease")
+        Sql("UPDATE operation_note SET remarks = 'recheck if BP < 90' WHERE otnote_code = @p0", ot)
         Sql("INSERT INTO operation_procedure (otnote_code, procedurename) VALUES (@p0, 'fundoplication'), (@p0, 'hiatus repair')", ot)
         Sql("INSERT INTO operation_type (otnote_code, operationtype) VALUES (@p0, 'elective')", ot)
 
@@ -60,6 +63,7 @@ Public Class OperationNotesTests
         Assert.Contains("Gita Gastro", html)
         Assert.Contains("<strong>lo line two</strong>", html)
         Assert.Contains("reflux disease", html)
+        Assert.Contains("recheck if BP &lt; 90", html)
         Assert.Contains("fundoplication,hiatus repair", html)
         Assert.Contains("Type of Operation</span> : elective", html)
     End Sub
