@@ -73,7 +73,7 @@ Partial Class PR_CallFroms
                 'Admit Date
                 strReturn &= "<td bgcolor='#F5F5F5'>Admit Date</td>"
                 If (Not IsDBNull(dtPatientName.Rows(0)("AdmitDate"))) Then
-                    strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dtPatientName.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                    strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dtPatientName.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                 Else
                     strReturn &= "<td><strong></strong></td>"
                 End If
@@ -148,7 +148,7 @@ Partial Class PR_CallFroms
 
                     strReturn &= "<td bgcolor='#F5F5F5'>Admit Date</td>"
                     If (Not IsDBNull(dt.Rows(0)("AdmitDate"))) Then
-                        strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                     Else
                         strReturn &= "<td><strong></strong></td>"
                     End If
@@ -186,6 +186,7 @@ Partial Class PR_CallFroms
 
             Return strReturn
         Catch ex As Exception
+            gn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Return Nothing
         End Try
 
@@ -265,9 +266,9 @@ Partial Class PR_CallFroms
 
                         If (Not IsDBNull(dt.Rows(0)("VisitDate"))) Then
                             If (Request("vsd_date") <> "") Then
-                                strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(Request("vsd_date"), Date), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                                strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(Request("vsd_date"), Date), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                             Else
-                                strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("VisitDate"), Date), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                                strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("VisitDate"), Date), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                             End If
 
                         Else
@@ -363,7 +364,7 @@ Partial Class PR_CallFroms
 
                     If (Not IsDBNull(dt.Rows(0)("AdmitDate"))) Then
 
-                        strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                        strReturn &= "<td class='PatientDetails'><strong>" & gn.GetDateString(CType(dt.Rows(0)("AdmitDate"), Date), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                     Else
                         strReturn &= "<td><strong></strong></td>"
                     End If
@@ -390,6 +391,7 @@ Partial Class PR_CallFroms
             End If
             Return strReturn
         Catch ex As Exception
+            gn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Return Nothing
         End Try
 

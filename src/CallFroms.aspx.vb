@@ -438,7 +438,7 @@ Partial Class PR_CallFroms
                     AssStrBuild.AppendLine(": --")
                 End If
                 AssStrBuild.AppendLine("</td>")
-                AssStrBuild.AppendLine("<tdstyle=''>")
+                AssStrBuild.AppendLine("<td style=''>")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
@@ -520,7 +520,7 @@ Partial Class PR_CallFroms
                     AssStrBuild.AppendLine(": --")
                 End If
                 AssStrBuild.AppendLine("</td>")
-                AssStrBuild.AppendLine("<tdstyle=''>")
+                AssStrBuild.AppendLine("<td style=''>")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
@@ -544,7 +544,7 @@ Partial Class PR_CallFroms
                     AssStrBuild.AppendLine(": --")
                 End If
                 AssStrBuild.AppendLine("</td>")
-                AssStrBuild.AppendLine("<tdstyle=''>")
+                AssStrBuild.AppendLine("<td style=''>")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
@@ -566,7 +566,7 @@ Partial Class PR_CallFroms
                     AssStrBuild.AppendLine(": --")
                 End If
                 AssStrBuild.AppendLine("</td>")
-                AssStrBuild.AppendLine("<tdstyle=''>")
+                AssStrBuild.AppendLine("<td style=''>")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
@@ -594,7 +594,7 @@ Partial Class PR_CallFroms
                     AssStrBuild.AppendLine(": --")
                 End If
                 AssStrBuild.AppendLine("</td>")
-                AssStrBuild.AppendLine("<tdstyle=''>")
+                AssStrBuild.AppendLine("<td style=''>")
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")

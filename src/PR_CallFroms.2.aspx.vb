@@ -65,7 +65,7 @@ Partial Class PR_CallFroms
                 End If
 
                 If (Not IsDBNull(dt_PatientInfo.Rows(0)("AdmitDate"))) Then
-                    strResult = strResult.Replace("[DATE]", Server.HtmlEncode(CStr(oGenFunction.GetDateString(dt_PatientInfo.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:m:ss tt"))))
+                    strResult = strResult.Replace("[DATE]", Server.HtmlEncode(CStr(oGenFunction.GetDateString(dt_PatientInfo.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:mm:ss tt"))))
                 Else
                     strResult = strResult.Replace("[DATE]", "")
                 End If

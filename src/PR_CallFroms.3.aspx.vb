@@ -102,8 +102,13 @@ Partial Class PR_CallFroms
                         sHx.AppendLine("<th class='TableHead' align='left;'  style='text-align:left;' >" & "Description" & "</th>")
                         sHx.AppendLine("<th class='TableHead' align='left' style='' >" & "Remarks" & "</th>")
                         sHx.AppendLine("</tr>")
+                        i = 0
+                        dtReqDatePrev = Nothing
                     End If
                     For Each dr As DataRow In dt.Select("", "PROCNAME Asc,REQDATE desc")
+                        If Not IsDBNull(dr("ReqDate")) Then
+                            objBLL.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
+                        End If
                         If dtReqDate <> dtReqDatePrev Then
                             dtReqDatePrev = dtReqDate
                             sHx.AppendLine("<tr>")
@@ -215,6 +220,7 @@ Partial Class PR_CallFroms
                             sHx.AppendLine("<td class='TableHead'>" & "Status" & "</td>")
                             sHx.AppendLine("</tr>")
                             Count = 0
+                            dtReqDatePrev = Nothing
                             For Each dr As DataRow In dtPrescription.Select("", "REQDATE desc")
                                 If Not IsDBNull(dr("ReqDate")) Then
                                     objBLL.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
@@ -283,6 +289,8 @@ Partial Class PR_CallFroms
                                     sDec = "Stat & Continue"
                                 ElseIf dr("ADV_STATUS") = 5 Then
                                     sDec = "Stat"
+                                Else
+                                    sDec = ""
                                 End If
                                 sHx.AppendLine("<td class='TableData'>" & sDec & "</td>")
                                 sHx.AppendLine("</tr>")

@@ -20,7 +20,7 @@ Partial Public Class PR_CallFroms
 
                 kk = ""
                 kk = kk & " data-pt_no=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("pt_no"))) & """"
-                kk = kk & " data-ot_date=" & row("ot_date")
+                kk = kk & " data-ot_date=""" & HttpUtility.HtmlAttributeEncode(CStr(row("ot_date"))) & """"
                 kk = kk & " data-ot_code=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("OTNOTE_CODE"))) & """"
                 kk = kk & " data-MHcode=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("ONC_MHCODE"))) & """"
 

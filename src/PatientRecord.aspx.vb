@@ -183,7 +183,7 @@ Partial Class PR_CallFroms
                     End If
                     HTML += "<td bgcolor='#F5F5F5'>Admit Date</td>"
                     If Not IsDBNull(ptInfo.Rows(0)("AdmitDate")) Then
-                        HTML += "<td class='PatientDetails'><strong>" & objGenFun.GetDateString(CDate(ptInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                        HTML += "<td class='PatientDetails'><strong>" & objGenFun.GetDateString(CDate(ptInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                     Else
                         HTML += "<td><strong></strong></td>"
                     End If

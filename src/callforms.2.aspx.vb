@@ -94,7 +94,7 @@ Partial Public Class PR_CallFroms
                 If dtAdmitDetail.Rows.Count > 0 Then
                     strHTML = strHTML.Replace("[PatientID]", Server.HtmlEncode(Request("Pt_No")))
                     strHTML = strHTML.Replace("[PatientName]", Server.HtmlEncode(StrConv(dtAdmitDetail.Rows(0)("PatientName").ToString, VbStrConv.ProperCase)))
-                    strHTML = strHTML.Replace("[Gender]", dtAdmitDetail.Rows(0)("PTC_SEX"))
+                    strHTML = strHTML.Replace("[Gender]", dtAdmitDetail.Rows(0)("PTC_SEX").ToString)
                     If IsDBNull(dtAdmitDetail.Rows(0)("PTD_DOB")) Then
                         strHTML = strHTML.Replace("[DobAge]", "")
                     Else

@@ -206,7 +206,7 @@ Partial Class PR_CallFroms
                 If Val(dtBookedOperations.Rows(0)("TOURNIQUETDURN")) = 0 Then
                     'Tourniquet Start Time
                     If Not IsDBNull(dtBookedOperations.Rows(0)("STARTTOUNIQUET")) Then
-                        htmlcontent = htmlcontent.Replace("[Start Torniquet]", objGen.GetDateString(CDate(dtBookedOperations.Rows(0)("STARTTOUNIQUET")), "dd/MM/yyyy hh:m:ss tt"))
+                        htmlcontent = htmlcontent.Replace("[Start Torniquet]", objGen.GetDateString(CDate(dtBookedOperations.Rows(0)("STARTTOUNIQUET")), "dd/MM/yyyy hh:mm:ss tt"))
                     Else
                         htmlcontent = htmlcontent.Replace("[Start Torniquet]", "")
                         RunScript("$('#tdStartTorn,#tdStartTorn1').hide();", True)
@@ -214,7 +214,7 @@ Partial Class PR_CallFroms
 
                     'Tourniquet End Time
                     If Not IsDBNull(dtBookedOperations.Rows(0)("ENDTOURNIQUET")) Then
-                        htmlcontent = htmlcontent.Replace("[End Torniquet]", objGen.GetDateString(CDate(dtBookedOperations.Rows(0)("ENDTOURNIQUET")), "dd/MM/yyyy hh:m:ss tt"))
+                        htmlcontent = htmlcontent.Replace("[End Torniquet]", objGen.GetDateString(CDate(dtBookedOperations.Rows(0)("ENDTOURNIQUET")), "dd/MM/yyyy hh:mm:ss tt"))
                     Else
                         htmlcontent = htmlcontent.Replace("[End Torniquet]", "")
                         RunScript("$('#tdEndTorn,#tdEndTorn1').hide();", True)

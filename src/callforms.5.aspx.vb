@@ -75,14 +75,14 @@ Partial Class PR_CallFroms
             ' With no consultations, only the empty wrapper div replaces [DetailsLink].
             If dtListIpConsult.Rows.Count > 0 Then
                 Dim cntIpConsult As Integer = 0
-                For Each drConsults As DataRow In dvIpConsult.Table.Rows
+                For Each drConsults As DataRow In dvIpConsult.ToTable.Rows
 
                     cntIpConsult += 1
 
 
                     sbDetailsLink.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                     sbDetailsLink.AppendLine("<table width='100%' border='0' class='SlipClass' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                    sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & GF.GetDateString(drConsults("VSD_DATE"), ("dd/MM/yyyy hh:m:ss tt")) & "</td>")
+                    sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & GF.GetDateString(drConsults("VSD_DATE"), ("dd/MM/yyyy hh:mm:ss tt")) & "</td>")
                     sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + HttpUtility.HtmlEncode(Convert.ToString(drConsults("DOC_NAME"))) & "</td>")
                     sbDetailsLink.AppendLine("</tr></table>")
                     sbDetailsLink.AppendLine("</div>")
@@ -115,12 +115,11 @@ Partial Class PR_CallFroms
                         sbDetailsLink.AppendLine("</tr>")
 
                     End If
-                    ' These Dims have no initializer, so they keep their values across passes of
-                    ' the consultation loop. cnt keeps counting from the previous consultation,
-                    ' and reqdate still holds the last date printed. That includes a date set in
-                    ' the previous medicine loop.
-                    Dim reqdate As Date
-                    Dim cnt As Integer
+                    ' These Dims are initialised on each pass of the consultation loop, so cnt
+                    ' numbers each consultation's investigations from 1 and the first
+                    ' investigation gets a date heading.
+                    Dim reqdate As Date = Nothing
+                    Dim cnt As Integer = 0
                     ' Rows are ordered by PROCNAME, not date, so the same date heading can print
                     ' more than once. For example, the dates 1st, 2nd, 1st across three procedures
                     ' give three headings.
@@ -174,6 +173,7 @@ Partial Class PR_CallFroms
                     Dim MedicineCnt As Integer = 0
                     Dim dose As Double = 0
                     Dim dvMedicine As New DataView()
+                    medrequest = New DataTable()
                     ' Val reads only leading numeric text, so "12ab" gives 12 and "abc" gives 0. A
                     ' key of 0 or below skips the medicine lookup.
                     If Val(drConsults("OPN_KEY")) > 0 Then
@@ -195,10 +195,11 @@ Partial Class PR_CallFroms
                         sbDetailsLink.AppendLine("</tr>")
 
                         MedicineCnt = 0
+                        reqdate = Nothing
                         For Each DRow As DataRow In medrequest.Rows
 
-                            ' reqdate is shared with the investigation loop. A medicine dated the
-                            ' same as the last investigation heading gets no new date row.
+                            ' reqdate is reset above, so the medicine table starts with its own
+                            ' date row.
                             If DRow("reqdate") <> reqdate Then
                                 reqdate = DRow("reqdate")
                                 sbDetailsLink.AppendLine("<tr>")

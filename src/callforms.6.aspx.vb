@@ -430,7 +430,7 @@ Partial Class PR_CallFroms
                                 ' column 0 is never shown and the result must carry at least seven
                                 ' columns. With fewer columns the index throws, the Catch block
                                 ' logs the error, and the page body is never assigned.
-                                If Not (dtM.Rows(0)(p + 1) Is Nothing) Then
+                                If Not IsDBNull(dtM.Rows(0)(p + 1)) Then
                                     PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtM.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
@@ -440,7 +440,7 @@ Partial Class PR_CallFroms
                             End If
 
                             If (dtE.Rows.Count > 0) Then
-                                If Not (dtE.Rows(0)(p + 1) Is Nothing) Then
+                                If Not IsDBNull(dtE.Rows(0)(p + 1)) Then
                                     PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtE.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
@@ -450,7 +450,7 @@ Partial Class PR_CallFroms
                             End If
 
                             If (dtN.Rows.Count > 0) Then
-                                If Not (dtN.Rows(0)(p + 1) Is Nothing) Then
+                                If Not IsDBNull(dtN.Rows(0)(p + 1)) Then
                                     PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtN.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")

@@ -361,8 +361,8 @@ Partial Public Class PR_CallFroms
 
                     StrVisitEntries.AppendLine("<tr>")
                     StrVisitEntries.AppendLine("<td>" & VisitDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</td>")
-                    StrVisitEntries.AppendLine("<td>" & Server.HtmlEncode(StrConv(CStr(VRow("DEPARTMENTName")), vbProperCase)) & "</td>")
-                    StrVisitEntries.AppendLine("<td>" & Server.HtmlEncode(StrConv(CStr(VRow("DoctorName")), vbProperCase)) & "</td>")
+                    StrVisitEntries.AppendLine("<td>" & Server.HtmlEncode(StrConv(VRow("DEPARTMENTName").ToString, vbProperCase)) & "</td>")
+                    StrVisitEntries.AppendLine("<td>" & Server.HtmlEncode(StrConv(VRow("DoctorName").ToString, vbProperCase)) & "</td>")
 
                     StrVisitEntries.AppendLine("</tr>")
                 Next
