@@ -55,7 +55,7 @@ Partial Class PR_CallFroms
 
             '--------------------------Patient Info Start----------------------------'
             TblPatientInfo = ""
-            TblPatientInfo = GenarateIpPatientInfo("")
+            TblPatientInfo = GenerateIpPatientInfo("")
             strPrintHtml = strPrintHtml.Replace("[tableIPPatientInfo]", TblPatientInfo)
             ' The hospital header is filled from the same page template text before the details
             ' are added.

@@ -47,7 +47,7 @@ Partial Class PR_CallFroms
             tr1 = fSB1.OpenText
             sResult = Server.HtmlDecode(tr1.ReadToEnd())
             tr1.Close()
-            sPatientName = GenarateIpPatientInfo("")
+            sPatientName = GenerateIpPatientInfo("")
             sResult = sResult.Replace("[tableIPPatientInfo]", sPatientName)
             sfUpHistory = ""
 

@@ -88,7 +88,7 @@ Partial Class PR_CallFroms
             Dim HtmTempInpatinet As String = ""
             objGenFunctions.HospitalInformation(HtmlCode, "")
 
-            HtmTempInpatinet = GenarateIpPatientInfo("")
+            HtmTempInpatinet = GenerateIpPatientInfo("")
             HtmlCode = HtmlCode.Replace("[tableIPPatientInfo]", HtmTempInpatinet)
 
             ' Rows(0) is read without a count check. An unknown or missing IP_NO throws, the

@@ -70,7 +70,7 @@ Partial Public Class PR_CallFroms
             Dim sIPInfo As String = ""
             objGenFx.HospitalInformation(htmlData, "")
 
-            sIPInfo = GenarateIpPatientInfo("")
+            sIPInfo = GenerateIpPatientInfo("")
             htmlData = htmlData.Replace("[tableIPPatientInfo]", sIPInfo)
 
             dtAdmissions = objInPatientBL.GetInPatientInfo(Request.QueryString("IP_NO").ToString)
@@ -286,7 +286,7 @@ Partial Public Class PR_CallFroms
 
             End If
 
-            sIPInfo = GenarateIpPatientInfo("")
+            sIPInfo = GenerateIpPatientInfo("")
             htmlData = htmlData.Replace("[tableIPPatientInfo]", sIPInfo)
 
             htmlData = htmlData.Replace("[NursingCarePlan]", AddNursingNotes(Request("IP_NO")))

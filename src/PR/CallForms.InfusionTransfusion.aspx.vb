@@ -11,7 +11,7 @@ Imports System.Web.Configuration
 Partial Class PR_CallFroms
     Inherits System.Web.UI.Page
 
-    Private Sub LoadInfuionTransfusionSummary()
+    Private Sub LoadInfusionTransfusionSummary()
         Dim oGenFunction As New GenFunction
         Try
             Dim dt_Admissions As New DataTable

@@ -42,7 +42,7 @@ Partial Class PR_CallFroms
 
             Dim ipPatientInfo As String
 
-            ipPatientInfo = GenarateIpPatientInfo("")
+            ipPatientInfo = GenerateIpPatientInfo("")
             ' The patient header goes in first, before HospitalInformation is called on the same
             ' string.
             ipHistoryData = ipHistoryData.Replace("[tableIPPatientInfo]", ipPatientInfo)

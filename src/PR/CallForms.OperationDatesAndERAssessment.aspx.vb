@@ -5,7 +5,7 @@ Imports Cylaza.Mediware.CAS.Domain
 Partial Public Class PR_CallFroms
     Inherits System.Web.UI.Page
 
-    Private Sub LoadOperationNotes()
+    Private Sub LoadOperationDates()
         Dim objOperationNotesBLL As New OperationNotesBLL()
         Dim dtOperationDate As New DataTable()
         Dim strData As String = ""
@@ -47,7 +47,7 @@ Partial Public Class PR_CallFroms
 
 #Region "Patient Records"
 
-    Private Sub LoadERAssesments()
+    Private Sub LoadERAssessments()
         Try
             Dim objInpatientBLL As New InPatientBLL()
             Dim dt As New DataTable()

@@ -58,7 +58,7 @@ Partial Class PR_CallFroms
 
             'Patient Information
             strHeader = ""
-            strHeader = GenarateIpPatientInfo("")
+            strHeader = GenerateIpPatientInfo("")
 
             ' String.Replace does nothing when a placeholder is absent from the template, so a
             ' renamed placeholder fails silently.
@@ -290,7 +290,7 @@ Partial Class PR_CallFroms
 
             'Patient Information
             strHeader = ""
-            strHeader = GenarateIpPatientInfo("")
+            strHeader = GenerateIpPatientInfo("")
 
             strSource = strSource.Replace("[tableIPPatientInfo]", strHeader)
 

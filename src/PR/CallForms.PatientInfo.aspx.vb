@@ -11,7 +11,7 @@ Partial Class PR_CallFroms
     Inherits System.Web.UI.Page
 
 #Region "Divisions"
-    Function GenarateIpPatientInfo(Optional ByVal type As String = "") As String
+    Function GenerateIpPatientInfo(Optional ByVal type As String = "") As String
 
         Dim bizInP As New InPatientBLL
         Dim dt_ret As New DataTable

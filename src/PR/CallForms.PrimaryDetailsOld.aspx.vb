@@ -55,7 +55,7 @@ Partial Class PR_CallFroms
             pname = Server.HtmlDecode(objstreamreader.ReadToEnd())
             objstreamreader.Close()
 
-            ptname = GenarateIpPatientInfo("")
+            ptname = GenerateIpPatientInfo("")
             pname = pname.Replace("[tableIPPatientInfo]", ptname)
 
             Dim strguides As String = ""

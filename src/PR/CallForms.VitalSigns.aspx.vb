@@ -38,7 +38,7 @@ Partial Class PR_CallFroms
             strContents = Server.HtmlDecode(objstreamreader.ReadToEnd())
             objstreamreader.Close()
             objHospitalSettingsDto = objSettingBl.GetHospitalSettings()
-            strIpPatientInfo = GenarateIpPatientInfo("")
+            strIpPatientInfo = GenerateIpPatientInfo("")
             ' The patient block goes into the template before the hospital details are applied and
             ' before the vitals table.
             strContents = strContents.Replace("[tableIPPatientInfo]", strIpPatientInfo)

@@ -59,7 +59,7 @@ Partial Public Class PR_CallFroms
                         End If
 
                     Case "InfusionTransfusion"
-                        Call LoadInfuionTransfusionSummary()
+                        Call LoadInfusionTransfusionSummary()
 
                     Case "DoctorsOrders"
                         Call LoadPrimaryDetails()
@@ -83,12 +83,12 @@ Partial Public Class PR_CallFroms
                     Case "PatientReferenceRequests"
                         Call PatientReferenceRequest()
                     Case "ER-Assessment"
-                        Call LoadERAssesments()
+                        Call LoadERAssessments()
 
                 End Select
 
                 If Request("CallFrom") = "CR" Then
-                    LoadOperationNotes()
+                    LoadOperationDates()
 
 
                 End If
