@@ -20,11 +20,7 @@ Partial Class PR_CallFroms
             Dim ObjIpAdmBll As New InPatientBLL
             Dim dtInpatientInfo As New DataTable
             Dim DtMedTreatMd As New DataTable
-            Dim DtMedAdmiInvestg As New DataTable
-            Dim ObjHosBll As New HospitalBLL
-            Dim Temp As String = ""
             Dim HtmlCode As String = ""
-            Dim Diagnosis As String = ""
             Dim ObjsettingsBLL As New SettingsBLL
             Dim objHospSettingsDto As New HospitalSettingsDto
             Dim DtAdmnSett As New DataTable
@@ -42,7 +38,7 @@ Partial Class PR_CallFroms
             Dim intASC_Activity As Long = 0
             Dim intASC_Plan As Long = 0
             Dim intASC_GenExam As Long = 0
-            Dim dblAproxCost As Double = 0
+            Dim dblApproxCost As Double = 0
 
             Dim objEMRIPDynamicPageGenerationBLL As New EMRIPDynamicPageGenerationBLL()
             DtAdmnSett = objEMRIPDynamicPageGenerationBLL.GetAdmnSettings()
@@ -69,7 +65,7 @@ Partial Class PR_CallFroms
                     intASC_GenExam = dr("ASN_EDNSLNO")
                 ElseIf dr("ASC_DESC") = "Cost" Then
                     ' The cost comes from the same ASN_EDNSLNO column that holds the section ids.
-                    dblAproxCost = dr("ASN_EDNSLNO")
+                    dblApproxCost = dr("ASN_EDNSLNO")
                 End If
             Next
 
@@ -85,11 +81,9 @@ Partial Class PR_CallFroms
             HtmlCode = Server.HtmlDecode(StrmRdr.ReadToEnd())
             StrmRdr.Close()
 
-            Dim HtmTempInpatinet As String = ""
             objGenFunctions.HospitalInformation(HtmlCode, "")
 
-            HtmTempInpatinet = GenerateIpPatientInfo("")
-            HtmlCode = HtmlCode.Replace("[tableIPPatientInfo]", HtmTempInpatinet)
+            HtmlCode = HtmlCode.Replace("[tableIPPatientInfo]", GenerateIpPatientInfo(""))
 
             ' Rows(0) is read without a count check. An unknown or missing IP_NO throws, the
             ' handler below logs it and nothing is rendered.
@@ -113,15 +107,13 @@ Partial Class PR_CallFroms
                 End If
 
 
-                Temp = ""
                 ' String.Replace replaces every occurrence, so the first row's text fills the
                 ' placeholder and later rows find nothing to replace. If the first row's ICC_DATA
                 ' is null, the section is blanked and hidden even when a later row has data.
                 If DtMedTreatMd.Select("EDN_SLNO=" + intASC_Compl.ToString + "", "").Length > 0 Then
                     For Each drow As DataRow In DtMedTreatMd.Select("EDN_SLNO=" + intASC_Compl.ToString + "", "")
                         If Not IsDBNull(drow("ICC_DATA")) Then
-                            Temp = HttpUtility.HtmlEncode(Convert.ToString(drow("ICC_DATA")))
-                            HtmlCode = HtmlCode.Replace("[PresentComplaint]", Temp)
+                            HtmlCode = HtmlCode.Replace("[PresentComplaint]", HttpUtility.HtmlEncode(Convert.ToString(drow("ICC_DATA"))))
                         Else
                             HtmlCode = HtmlCode.Replace("[PresentComplaint]", "")
                             ' Hiding is done in the browser by element id, so TblPresent and the
@@ -333,7 +325,7 @@ Partial Class PR_CallFroms
 
                 ' The cost uses default Double formatting in the current culture. For example,
                 ' 2500 prints as "Rs. 2500/-", and 0 is printed when no Cost setting exists.
-                HtmlCode = HtmlCode.Replace("[APROXCOST]", "Rs. " & dblAproxCost & "/-")
+                HtmlCode = HtmlCode.Replace("[APROXCOST]", "Rs. " & dblApproxCost & "/-")
 
                 If Not IsDBNull(DtMedTreatMd.Rows(0)("Doc_name")) Then
                     ' The entering doctor comes from the first treatment row. The code is

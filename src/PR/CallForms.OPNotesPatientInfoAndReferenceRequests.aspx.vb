@@ -31,15 +31,10 @@ Partial Class PR_CallFroms
         Dim oVisits As New DataTable
         Dim HTML As String = ""
         Dim objGenFun As New GenFunction
-        Dim dtPatInfo As New DataTable
-        Dim strTemp As String = ""
-        Dim dtFollowUp As New DataTable
         Dim objPatientBLL As New PatientBLL
         Dim objOpConsultBLL As New OpConsultBLL  'CREATE OBJECT FOR OPCONSULTBLL
-        Dim OpConsultDto As New OpConsultDto
         Try
 
-            HTML = ""
             ' The table and the Patient ID label cell are opened here for both paths. Each path
             ' then appends the matching value cell before adding its own rows.
             HTML += "<table width='100%' class='CommonTable  TableData'>"
@@ -235,16 +230,14 @@ Partial Class PR_CallFroms
         Dim dtAdmissions As New DataTable
         Dim dtPat As New DataTable
         Dim inPt As New InPatientBLL
-        Dim objghd As New HospitalBLL
         Dim objReference As New ReferenceBLL
-        Dim curHtml, HTML As String
+        Dim HTML As String
         Dim RefString As String
         Dim myreader As StreamReader
         Dim objpatient As New PatientBLL
         Dim gen As New GenFunction
-        Dim ErrorText, IP_NO, PT_NO As String
+        Dim IP_NO, PT_NO As String
         Dim Address1, Address2 As String
-        curHtml = ""
         HTML = ""
         RefString = ""
         Try
@@ -253,8 +246,8 @@ Partial Class PR_CallFroms
             Dim filelocn As String = Server.MapPath("~") + "\Html\"
             Dim file As New FileInfo(filelocn + "PatientReferenceRequest.htm")
             myreader = file.OpenText
-            ' The whole template is decoded before placeholders are replaced. Every value is
-            ' encoded after this step, so inserted text is never decoded back into markup.
+            ' The whole template is decoded before placeholders are replaced. Values inserted
+            ' after this step are not decoded again.
             HTML = Server.HtmlDecode(myreader.ReadToEnd)
             myreader.Close()
             gen.HospitalInformation(HTML, "")

@@ -24,7 +24,6 @@ Partial Class PR_CallFroms
         Try
             If type.Length > 0 Then
                 dtPatientName = bizInP.GetPatientDataForAdmissionPrint(Request("IPNO"))
-                strReturn = ""
                 strReturn &= "<table width='100%' class='CommonTable  TableData'>"
                 strReturn &= "<tbody><tr>"
                 strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Patient ID</td>"
@@ -61,7 +60,6 @@ Partial Class PR_CallFroms
                 strReturn &= " <tr>"
                 strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                 dt_ret = bizInP.GetInPatientInfo(Request.QueryString("IP_NO").ToString)
-                Dim adds As String = ""
                 If dt_ret.Rows.Count > 0 Then
                     If Not IsDBNull(dt_ret.Rows(0)("address1")) Then
                         strReturn &= " <td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(dt_ret.Rows(0)("address1")) & "</strong></td>"
@@ -97,7 +95,6 @@ Partial Class PR_CallFroms
                 strReturn &= "</tr>"
                 strReturn &= "</tr> </tbody></table>"
             Else
-                strReturn = ""
                 strReturn &= "<table width='100%' class='CommonTable  TableData'>"
                 strReturn &= "<tbody><tr>"
                 strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Patient ID</td>"
@@ -175,7 +172,7 @@ Partial Class PR_CallFroms
 
                     strReturn &= "<tr>"
                     strReturn &= "<td bgcolor='#F5F5F5'>Region</td>"
-                    strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tmpDt.Rows(0)("REGION")) = True, "", tmpDt.Rows(0)("REGION"))) & "</strong></td>"
+                    strReturn &= "<td class='PatientDetails'><strong>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tmpDt.Rows(0)("REGION")), "", tmpDt.Rows(0)("REGION"))) & "</strong></td>"
                     strReturn &= "<td bgcolor='#F5F5F5'></td>"
                     strReturn &= "<td><strong></strong></td>"
                     strReturn &= "</tr>"
@@ -195,26 +192,20 @@ Partial Class PR_CallFroms
     Function generateOPPatientInfo(Optional ByVal mode As String = "") As String
 
         Dim bizInP As New InPatientBLL
-        Dim dt_ret As New DataTable
         Dim dt As New DataTable
         Dim dtPat As New DataTable
         Dim biz As PatientBLL
         Dim bizOpConsult As OpConsultBLL
-        Dim dtoOpConsult As OpConsultDto
         Dim strReturn As String = ""
         Dim gn As New GenFunction
         Dim ds As New DataTable
-        Dim Age As String = ""
-        Dim dtPatientName As New DataTable
 
         biz = New PatientBLL
         bizOpConsult = New OpConsultBLL
-        dtoOpConsult = New OpConsultDto
 
 
         Try
 
-            strReturn = ""
             strReturn &= "<table width='100%' class='CommonTable  TableData'>"
             strReturn &= "<tbody><tr>"
             strReturn &= "<td bgcolor='#F5F5F5' class='style1'>Patient ID</td>"

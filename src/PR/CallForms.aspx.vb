@@ -101,21 +101,15 @@ Partial Public Class PR_CallFroms
     End Sub
     Private Sub LoadRegistrationDetails()
         Try
-            Dim ObjInsuranceBLL As New InsuranceBLL
             Dim ObjPatientBLL As New PatientBLL
 
 
             Dim ObjHospitalBLL As New HospitalBLL
             Dim dtHospital As New DataTable
 
-            Dim dt1 As New DataTable
-
             Dim PatientInfo As String = ""
-            Dim AdmissionInfo As String = ""
             Dim DOBAge As String = ""
             Dim dt As New DataTable
-
-            Dim objDoctorBLL As New DoctorBLL
 
             Dim objGenFunction As New GenFunction()
 
@@ -268,9 +262,7 @@ Partial Public Class PR_CallFroms
                 PatientInfo = PatientInfo.Replace("[Date]", AdmissionDate)
                 Dim objPAssessmentBLL As New PAssessmentBLL
                 Dim PatientType As String = objPAssessmentBLL.GetPatientType(dt.Rows(0).Item("ptcode").ToString())
-                If Not IsDBNull(PatientType) Then
-                    PatientInfo = PatientInfo.Replace("[PatientType]", Server.HtmlEncode(PatientType))
-                End If
+                PatientInfo = PatientInfo.Replace("[PatientType]", Server.HtmlEncode(PatientType))
                 If Not IsDBNull(dt.Rows(0)("NEXTOFKIN")) Then
                     PatientInfo = PatientInfo.Replace("[FatherName]", Server.HtmlEncode(StrConv(dt.Rows(0)("NEXTOFKIN").ToString(), VbStrConv.ProperCase)))
                     PatientInfo = PatientInfo.Replace("[RelationType]", Server.HtmlEncode(StrConv(dt.Rows(0)("KinRelation").ToString(), VbStrConv.ProperCase)))
@@ -313,7 +305,7 @@ Partial Public Class PR_CallFroms
 
                 'UPDATE BY
                 If Not IsDBNull(dt.Rows(0)("UserName")) Then
-                    PatientInfo = PatientInfo.Replace("[EnteredBy]", Server.HtmlEncode(dt.Rows(0)("UserName").ToString())).ToString()
+                    PatientInfo = PatientInfo.Replace("[EnteredBy]", Server.HtmlEncode(dt.Rows(0)("UserName").ToString()))
                 Else
                     PatientInfo = PatientInfo.Replace("[EnteredBy]", "")
                 End If
@@ -322,9 +314,7 @@ Partial Public Class PR_CallFroms
 
                 PatientInfo = PatientInfo.Replace("[OutpatientConsultations]", VisitEntries(Request("PT_NO").ToString))
 
-                Dim AdmissionEntriesInfo As String = ""
-
-                AdmissionEntriesInfo = AdmissionEntries(Request("PT_No").ToString)
+                Dim AdmissionEntriesInfo As String = AdmissionEntries(Request("PT_No").ToString)
 
                 If AdmissionEntriesInfo = "" Then
                     PatientInfo = PatientInfo.Replace("[AdmissionHead]", "")
@@ -346,7 +336,6 @@ Partial Public Class PR_CallFroms
             Dim dtVisitEntries As DataTable
             Dim ObjInPatientBLL As New InPatientBLL
             Dim StrVisitEntries As New System.Text.StringBuilder
-            dtVisitEntries = New DataTable
             dtVisitEntries = ObjInPatientBLL.GetPatientVisitListForPrint(PatNo)
 
             StrVisitEntries.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
