@@ -9,7 +9,7 @@ Partial Public Class PR_CallFroms
         Dim objOperationNotesBLL As New OperationNotesBLL()
         Dim dtOperationDate As New DataTable()
         Dim strData As String = ""
-        Dim kk As String = ""
+        Dim strAttributes As String = ""
         Dim cnt As Integer = 0
         Dim objGenFunction As New GenFunction()
         Try
@@ -18,16 +18,15 @@ Partial Public Class PR_CallFroms
             strData = strData & "<ul style='padding-left: 0px; margin-top: 0px;'>"
             For Each row In dtOperationDate.Rows
 
-                kk = ""
-                kk = kk & " data-pt_no=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("pt_no"))) & """"
-                kk = kk & " data-ot_date=""" & HttpUtility.HtmlAttributeEncode(CStr(row("ot_date"))) & """"
-                kk = kk & " data-ot_code=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("OTNOTE_CODE"))) & """"
-                kk = kk & " data-MHcode=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("ONC_MHCODE"))) & """"
+                strAttributes = " data-pt_no=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("pt_no"))) & """"
+                strAttributes = strAttributes & " data-ot_date=""" & HttpUtility.HtmlAttributeEncode(CStr(row("ot_date"))) & """"
+                strAttributes = strAttributes & " data-ot_code=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("OTNOTE_CODE"))) & """"
+                strAttributes = strAttributes & " data-MHcode=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("ONC_MHCODE"))) & """"
 
                 If cnt = 0 Then
-                    strData = strData & " <li class='MenuActive' " & kk & ">"
+                    strData = strData & " <li class='MenuActive' " & strAttributes & ">"
                 Else
-                    strData = strData & " <li " & kk & ">"
+                    strData = strData & " <li " & strAttributes & ">"
                 End If
                 strData = strData & "<span class='DClass'>" & objGenFunction.GetDateString(row("ot_date"), "dd/MM/yyyy") & "</span> "
 
@@ -49,26 +48,16 @@ Partial Public Class PR_CallFroms
 
     Private Sub LoadERAssessments()
         Try
-            Dim objInpatientBLL As New InPatientBLL()
-            Dim dt As New DataTable()
-            Dim dtPHYASSMASTER As New DataTable()
-            Dim dtPHYASSDETAIL As New DataTable()
-            Dim dtDetails As New DataTable()
-            Dim htmlPath As String = ""
-            Dim objDto As New InfusionTransfusionDto()
-            Dim objBll As New InfusionTransfusionBLL()
-            Dim sb As New System.Text.StringBuilder()
             Dim objGenFunction As New GenFunction()
             Dim strTemplate As String = ""
             Dim strHtmlPath As String = Server.MapPath("~") & "\Html\"
-            ' Load Html Cntent
+            ' Load HTML content
             Dim fileName = New System.IO.FileInfo(strHtmlPath & "AssessmentCommon.htm")
             Dim fileReader As System.IO.StreamReader
             fileReader = fileName.OpenText()
             strTemplate = Server.HtmlDecode(fileReader.ReadToEnd)
             fileReader.Close()
-            Dim strTitleHead As String = ""
-            strTitleHead = " <table width='100%' border='0' class='HeadStyle' align='center' cellspacing='0' cellpadding='0'><tr>" _
+            Dim strTitleHead As String = " <table width='100%' border='0' class='HeadStyle' align='center' cellspacing='0' cellpadding='0'><tr>" _
                   & "  <td class='HeadStyle' style='text-align: center;' width='92%'>" _
                   & "  <strong>ER Assessment</strong> </td></tr></table>"
             strTemplate = strTemplate.Replace("[Title_Head]", strTitleHead)
@@ -79,35 +68,35 @@ Partial Public Class PR_CallFroms
             strTemplate = strTemplate.Replace("[tableIPPatientInfo]", strPTInfo)
             strTemplate = strTemplate.Replace("[AdditionalInfo]", "")
 
-            Dim dtPhysican As New DataTable
+            Dim dtPhysician As New DataTable
             Dim strData As String = ""
             Dim objPhysicianAssesmentBLL As New PhysicianAssesmentBLL
             Dim lngPtNo As Long
             Dim lngOpnKey As Long
             If Long.TryParse(Request("pt_no"), lngPtNo) AndAlso Long.TryParse(Request("opn_key"), lngOpnKey) Then
-                dtPhysican = objPhysicianAssesmentBLL.GetPhysicianAssesMaster("PM.PT_NO=" & lngPtNo & " and PM.OPN_KEY=" & lngOpnKey)
+                dtPhysician = objPhysicianAssesmentBLL.GetPhysicianAssesMaster("PM.PT_NO=" & lngPtNo & " and PM.OPN_KEY=" & lngOpnKey)
             End If
 
-            If dtPhysican.Rows.Count > 0 Then
+            If dtPhysician.Rows.Count > 0 Then
                 strData = strData + "<table width='100%'><tr><td><div style='text-align:left;'>" &
                                                     "<table width=100% margin-top:0px>" &
                                     "<tr style='height:30px;'>" +
-                                     "<td><span class='SubHeadStyle'><b>Exam Time :</b></span>&nbsp&nbsp " & HttpUtility.HtmlEncode(Convert.ToString(dtPhysican.Rows(0)("ERC_EXAMTIME"))) & " Hours <td></tr>"
+                                     "<td><span class='SubHeadStyle'><b>Exam Time :</b></span>&nbsp&nbsp " & HttpUtility.HtmlEncode(Convert.ToString(dtPhysician.Rows(0)("ERC_EXAMTIME"))) & " Hours <td></tr>"
                 strData = strData + "<tr style='height:0px;'>" +
-                                        "<td><span class='SubHeadStyle'><b>CAD Risk :</b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp" & HttpUtility.HtmlEncode(Convert.ToString(dtPhysican.Rows(0)("ERC_OTHCADRISK"))) & "</td><td></td></tr> "
+                                        "<td><span class='SubHeadStyle'><b>CAD Risk :</b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp" & HttpUtility.HtmlEncode(Convert.ToString(dtPhysician.Rows(0)("ERC_OTHCADRISK"))) & "</td><td></td></tr> "
                 strData = strData + "<tr style='height:30px;'>" +
-                                        "<td><span class='SubHeadStyle'><b>LAB:</b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp" & HttpUtility.HtmlEncode(Convert.ToString(dtPhysican.Rows(0)("ERC_LABOTHER"))) & "</td><td></td></tr> "
+                                        "<td><span class='SubHeadStyle'><b>LAB:</b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp" & HttpUtility.HtmlEncode(Convert.ToString(dtPhysician.Rows(0)("ERC_LABOTHER"))) & "</td><td></td></tr> "
 
                 strData = strData + "<tr><td style='height: 15px;width:92%; background-color: rgb(224, 223, 223);' colspan='6'><b>Assessment / Plan</b></td></tr>"
 
-                If dtPhysican.Rows(0)("ERC_ECG").ToString() = "Y" Then
-                    strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>ECG : </b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp YES</td><td><b>Interpretation :</b> " & HttpUtility.HtmlEncode(dtPhysican.Rows(0)("ERC_ECGINTERPRETATION").ToString()) & " </td></tr> "
+                If dtPhysician.Rows(0)("ERC_ECG").ToString() = "Y" Then
+                    strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>ECG : </b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp YES</td><td><b>Interpretation :</b> " & HttpUtility.HtmlEncode(dtPhysician.Rows(0)("ERC_ECGINTERPRETATION").ToString()) & " </td></tr> "
                 Else
                     strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>ECG : </b></span>&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp&nbsp NO</td><td></td></tr> "
                 End If
 
-                If dtPhysican.Rows(0)("ERC_XRAY").ToString() = "Y" Then
-                    strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>X-RAY : </b></span>&nbsp&nbsp&nbspYES</td><td><b>Interpretation :</b> " & HttpUtility.HtmlEncode(dtPhysican.Rows(0)("ERC_XRAYINTERPRETATION").ToString()) & " </td></br></tr> "
+                If dtPhysician.Rows(0)("ERC_XRAY").ToString() = "Y" Then
+                    strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>X-RAY : </b></span>&nbsp&nbsp&nbspYES</td><td><b>Interpretation :</b> " & HttpUtility.HtmlEncode(dtPhysician.Rows(0)("ERC_XRAYINTERPRETATION").ToString()) & " </td></br></tr> "
                 Else
                     strData = strData & "<tr style='height:30px;'><td><span class='SubHeadStyle'><b>X-RAY: </b></span>&nbsp&nbsp&nbsp&nbsp NO</td><td></td></br></tr> "
                 End If
@@ -116,12 +105,10 @@ Partial Public Class PR_CallFroms
             End If
 
             Dim objPrescriptBLL As New PrescriptionBLL()
-            Dim dtast As New DataTable
-            Dim viewMed As New DataView
-            Dim viewGrid As New DataView
-            dtast = objPrescriptBLL.LoadERMedforPR(Request("pt_no").Trim.ToString, objGenFunction.GetDateString(CDate(Request("vsd_date")), "dd/MM/yyyy"), Request("opn_key"))
+            Dim dtERMedicines As New DataTable
+            dtERMedicines = objPrescriptBLL.LoadERMedforPR(Request("pt_no").Trim, objGenFunction.GetDateString(CDate(Request("vsd_date")), "dd/MM/yyyy"), Request("opn_key"))
 
-            If dtast.Rows.Count > 0 Then
+            If dtERMedicines.Rows.Count > 0 Then
                 strData = strData & "<tr style='text-align:left;'><td style='height: 15px;width:92%; background-color: rgb(224, 223, 223);' colspan='6'><b>Emergency Medicine Given</b></td></tr>"
                 strData = strData & "<tr><td><table width='100%' class='TableData FS11 TableDataHover' align='left' cellpadding='0' cellspacing='1'>"
                 strData = strData & " <tr>"
@@ -136,7 +123,7 @@ Partial Public Class PR_CallFroms
                 strData = strData & "<th class='TableHead'>Time given</th>"
                 strData = strData & "</tr>"
 
-                For Each row As DataRow In dtast.Rows
+                For Each row As DataRow In dtERMedicines.Rows
 
                     strData = strData & "<tr style='text-align:left;'>"
                     If Not IsDBNull(row("EditTime")) Then

@@ -21,17 +21,11 @@ Partial Class PR_CallFroms
         Dim objGen As New GenFunction
 
         Try
-            Dim objIPBo As New InPatientBLL
             Dim dtBookedOperations As New DataTable
-            Dim dtPatDtls As New DataTable
-            Dim objHosBo As New HospitalBLL
-            Dim sFD_NAME As String = ""
-            Dim strSurgery As String = ""
             Dim htmlcontent As String = ""
-            Dim hostname As String = ""
             Dim objBo As New OperationNotesBLL
             Dim dtList As New DataTable
-            Dim dtList1 As New DataTable
+            Dim dtSurgeons As New DataTable
             Dim dr As DataRow
             Dim ObservationData As New StringBuilder
             Dim sb As New StringBuilder
@@ -39,7 +33,7 @@ Partial Class PR_CallFroms
             Dim sOTNoteCode As String = ""
 
             Dim assistants As String = ""
-            Dim Hassistants As String = ""
+            Dim assistantNames As String = ""
 
             Dim filepath As String
             Dim fileinfo As FileInfo
@@ -53,8 +47,6 @@ Partial Class PR_CallFroms
             strReader = fileinfo.OpenText
             htmlcontent = Server.HtmlDecode(strReader.ReadToEnd)
             strReader.Close()
-
-            Dim objCri As New Criteria
 
             'Patient and Hospital Information
             objGen.HospitalInformation(htmlcontent, Request("sMhCode"))
@@ -80,20 +72,20 @@ Partial Class PR_CallFroms
                 'For Doctor Details
 
 
-                dtList1 = objBo.GetOperationNotesSurgeon(CLng(sOTNoteCode))
+                dtSurgeons = objBo.GetOperationNotesSurgeon(CLng(sOTNoteCode))
 
-                If dtList1.Rows.Count > 0 Then
-                    For Each dr In dtList1.Rows
+                If dtSurgeons.Rows.Count > 0 Then
+                    For Each dr In dtSurgeons.Rows
                         If dr("SURGASST") = 2 Then
                             If Not assistants = "" Then
                                 assistants = assistants + ", "
                             End If
                             assistants = assistants & "Dr." & dr("ASST_NAME") & "  " & dr("DOC_QUAL")
                         ElseIf dr("SURGASST") = 3 Then
-                            If Not Hassistants = "" Then
-                                Hassistants = Hassistants + ", "
+                            If Not assistantNames = "" Then
+                                assistantNames = assistantNames + ", "
                             End If
-                            Hassistants = Hassistants & "Dr." & dr("ASST_NAME") & "  " & dr("DOC_QUAL")
+                            assistantNames = assistantNames & "Dr." & dr("ASST_NAME") & "  " & dr("DOC_QUAL")
                         End If
                     Next
                 End If
@@ -106,9 +98,9 @@ Partial Class PR_CallFroms
                     RunScript("$('#TblSurgeon').hide();", True)
                 End If
 
-                If Not Hassistants = "" Then
+                If Not assistantNames = "" Then
                     htmlcontent = htmlcontent.Replace("[Head Assistants]", "<span class='SubHeadStyle'>Assistants</span>")
-                    htmlcontent = htmlcontent.Replace("[Assistants]", Hassistants)
+                    htmlcontent = htmlcontent.Replace("[Assistants]", assistantNames)
 
                 Else
                     htmlcontent = htmlcontent.Replace("[Head Assistants]", "")
@@ -656,7 +648,7 @@ Partial Class PR_CallFroms
                 'Tranasfered To
                 If Not IsDBNull(dtBookedOperations.Rows(0)("ADMBED")) Then
                     If dtBookedOperations.Rows(0)("ADMBED") = "Y" Then
-                        htmlcontent = htmlcontent.Replace("[TransferedTo]", IIf(dtBookedOperations.Rows(0)("ADMBED") = "Y", "Admitted Bed", ""))
+                        htmlcontent = htmlcontent.Replace("[TransferedTo]", "Admitted Bed")
                     End If
 
 
@@ -741,7 +733,6 @@ Partial Class PR_CallFroms
             dt = objBo.GetSavedImages(CLng(Val(sOTNoteCode)), 0)
             If dt.Rows.Count > 0 AndAlso IsSinglePathSegment(Request("Pt_no")) Then
 
-                Dim dtSettings1 As DataTable
                 Dim objSettingsBo As New SettingsBLL
                 Dim oHospitalSettingsDto As New HospitalSettingsDto
 
@@ -775,7 +766,7 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(dtBookedOperations.Rows(0)("otheradv")) Then
                     ObservationData.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
                     ObservationData.AppendLine("<tr>")
-                    ObservationData.AppendLine("<td class='TableData'><pre> " & Server.HtmlEncode(StrConv(CStr(IIf(IsDBNull(dtBookedOperations.Rows(0)("otheradv")), "", dtBookedOperations.Rows(0)("otheradv"))), VbStrConv.ProperCase)) & "</pre></td>")
+                    ObservationData.AppendLine("<td class='TableData'><pre> " & Server.HtmlEncode(StrConv(CStr(dtBookedOperations.Rows(0)("otheradv")), VbStrConv.ProperCase)) & "</pre></td>")
 
                     ObservationData.AppendLine("</tr>")
                     ObservationData.AppendLine("</table>")
@@ -792,9 +783,9 @@ Partial Class PR_CallFroms
                     RunScript("$('#TblPostOperativeOrders').hide();", True)
                 End If
 
-                If dtList1.Rows.Count > 0 Then
-                    If Not IsDBNull(dtList1.Rows(0)("PrepDocname")) Then
-                        htmlcontent = htmlcontent.Replace("[PreparedBy]", "Prepared By : " & dtList1.Rows(0)("PrepDocname") & " " & dtList1.Rows(0)("PrepDocQual"))
+                If dtSurgeons.Rows.Count > 0 Then
+                    If Not IsDBNull(dtSurgeons.Rows(0)("PrepDocname")) Then
+                        htmlcontent = htmlcontent.Replace("[PreparedBy]", "Prepared By : " & dtSurgeons.Rows(0)("PrepDocname") & " " & dtSurgeons.Rows(0)("PrepDocQual"))
                     Else
                         htmlcontent = htmlcontent.Replace("[PreparedBy]", "")
                     End If
@@ -811,8 +802,6 @@ Partial Class PR_CallFroms
 
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-        Finally
-
         End Try
 
     End Sub

@@ -15,20 +15,13 @@ Partial Public Class PR_CallFroms
 
     Private Sub OperationNotesForGI(Optional mode As String = "")
 
-        Dim objGI As New GenFunction
+        Dim objGen As New GenFunction
 
         Try
 
-            Dim objInpatientBLL As New InPatientBLL
-            Dim dt As DataTable = New DataTable
-
             Dim OTDataTable As DataTable = New DataTable
-            Dim objHospitalBLL As New HospitalBLL
 
-            Dim PrepDocname As String = ""
             Dim docname As String = ""
-            Dim Preparedby As String = ""
-            Dim assiname As String = ""
             Dim objOperationNotesBLL As New OperationNotesBLL
             Dim ScrubDataTable As DataTable = New DataTable
             Dim SurgeonDataTable As DataTable = New DataTable
@@ -38,10 +31,7 @@ Partial Public Class PR_CallFroms
             Dim SurgeonString As String = ""
             Dim Procedure As String = ""
             Dim Operation As String = ""
-            Dim asciiChars As String = "'"
-            Dim sourceString As String = ""
-            Dim oClos As New StringBuilder
-            Dim sClos As New StringBuilder
+            Dim ClosureHtml As New StringBuilder
             Dim imgs As New StringBuilder
             Dim path As String
             Dim file As System.IO.FileInfo
@@ -55,7 +45,7 @@ Partial Public Class PR_CallFroms
 
             html = Server.HtmlDecode(sr.ReadToEnd)
             sr.Close()
-            objGI.HospitalInformation(html, "")
+            objGen.HospitalInformation(html, "")
             If mode = "OP" Then
                 html = html.Replace("[tableIPPatientInfo]", generateOPPatientInfoForOPNotes("OP"))
             ElseIf mode = "IP" Then
@@ -72,18 +62,18 @@ Partial Public Class PR_CallFroms
                 SurgeonDataTable = objOperationNotesBLL.GetOperationNotesSurgeon(Request("OT_CODE"))
                 If SurgeonDataTable.Rows.Count > 0 Then
 
-                    For Each ScrubValue As DataRow In SurgeonDataTable.Rows
+                    For Each SurgeonValue As DataRow In SurgeonDataTable.Rows
 
-                        If ScrubValue("SURGASST") = 2 Then
+                        If SurgeonValue("SURGASST") = 2 Then
                             If SurgeonString <> "" Then
                                 SurgeonString = SurgeonString & ", "
                             End If
-                            SurgeonString = SurgeonString & "Dr." & ScrubValue("ASST_NAME") & "  " & ScrubValue("DOC_QUAL")
-                        ElseIf ScrubValue("SURGASST") = 3 Then
+                            SurgeonString = SurgeonString & "Dr." & SurgeonValue("ASST_NAME") & "  " & SurgeonValue("DOC_QUAL")
+                        ElseIf SurgeonValue("SURGASST") = 3 Then
                             If AssistantsString <> "" Then
                                 AssistantsString = AssistantsString & ", "
                             End If
-                            AssistantsString = AssistantsString & "Dr." & ScrubValue("ASST_NAME") & "  " & ScrubValue("DOC_QUAL")
+                            AssistantsString = AssistantsString & "Dr." & SurgeonValue("ASST_NAME") & "  " & SurgeonValue("DOC_QUAL")
                         End If
 
                     Next
@@ -153,7 +143,6 @@ Partial Public Class PR_CallFroms
                     html = html.Replace("[OperatingSurgeon]", "")
                     RunScript("$('#Tbloperatingsurgeon').hide();", True)
                 End If
-                docname = ""
                 ScrubDataTable = objOperationNotesBLL.GetScrubNurse(Request("OT_CODE"))
                 If ScrubDataTable.Rows.Count > 0 Then
 
@@ -216,13 +205,13 @@ Partial Public Class PR_CallFroms
                 End If
 
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("OTSTARTTIME")) Then
-                    html = html.Replace("[Start Time]", objGI.GetDateString(CDate(OTDataTable.Rows.Item(0).Item("OTSTARTTIME")), "dd/MM/yyyy hh:mm:ss tt").Trim())
+                    html = html.Replace("[Start Time]", objGen.GetDateString(CDate(OTDataTable.Rows.Item(0).Item("OTSTARTTIME")), "dd/MM/yyyy hh:mm:ss tt").Trim())
                 Else
                     html = html.Replace("[Start Time]", "")
                 End If
 
                 If Not IsDBNull(OTDataTable.Rows.Item(0).Item("OTENDTIME")) Then
-                    html = html.Replace("[End Time]", objGI.GetDateString(CDate(OTDataTable.Rows.Item(0).Item("OTENDTIME")), "dd/MM/yyyy hh:mm:ss tt"))
+                    html = html.Replace("[End Time]", objGen.GetDateString(CDate(OTDataTable.Rows.Item(0).Item("OTENDTIME")), "dd/MM/yyyy hh:mm:ss tt"))
                 Else
                     html = html.Replace("[End Time]", "")
                 End If
@@ -377,34 +366,34 @@ Partial Public Class PR_CallFroms
                 ScrubDataTable = objOperationNotesBLL.GetWoundClosure(Request("OT_CODE"))
                 If ScrubDataTable.Rows.Count > 0 Then
 
-                    oClos.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
+                    ClosureHtml.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
 
-                    oClos.AppendLine("<tr>")
-                    oClos.AppendLine("<td class='TableHead' style='font-weight:bold'>Sl#</td>")
-                    oClos.AppendLine("<td class='TableHead' style='font-weight:bold'>Wound Closure</td>")
-                    oClos.AppendLine("<td class='TableHead' style='font-weight:bold'>Suture Material</td>")
-                    oClos.AppendLine("</tr>")
+                    ClosureHtml.AppendLine("<tr>")
+                    ClosureHtml.AppendLine("<td class='TableHead' style='font-weight:bold'>Sl#</td>")
+                    ClosureHtml.AppendLine("<td class='TableHead' style='font-weight:bold'>Wound Closure</td>")
+                    ClosureHtml.AppendLine("<td class='TableHead' style='font-weight:bold'>Suture Material</td>")
+                    ClosureHtml.AppendLine("</tr>")
 
                     inc = 0
 
-                    For Each ScrubValue As DataRow In ScrubDataTable.Rows
+                    For Each ClosureValue As DataRow In ScrubDataTable.Rows
                         inc += 1
-                        oClos.AppendLine("<tr>")
-                        oClos.AppendLine("<td class='TableData'>" & inc & "</td>")
+                        ClosureHtml.AppendLine("<tr>")
+                        ClosureHtml.AppendLine("<td class='TableData'>" & inc & "</td>")
 
-                        oClos.AppendLine("<td class='TableData'>" & IIf(IsDBNull(ScrubValue("Wo_DESC")), "", ScrubValue("Wo_DESC")) & "</td>")
+                        ClosureHtml.AppendLine("<td class='TableData'>" & IIf(IsDBNull(ClosureValue("Wo_DESC")), "", ClosureValue("Wo_DESC")) & "</td>")
 
-                        oClos.AppendLine("<td class='TableData'>" & IIf(IsDBNull(ScrubValue("SM_DESC")), "", ScrubValue("SM_DESC")) & "</td>")
+                        ClosureHtml.AppendLine("<td class='TableData'>" & IIf(IsDBNull(ClosureValue("SM_DESC")), "", ClosureValue("SM_DESC")) & "</td>")
 
-                        oClos.AppendLine("</tr>")
+                        ClosureHtml.AppendLine("</tr>")
 
                     Next
 
-                    oClos.AppendLine("</table>")
+                    ClosureHtml.AppendLine("</table>")
 
-                    If oClos.ToString <> "" Then
+                    If ClosureHtml.ToString <> "" Then
                         html = html.Replace("[Head WoundDescr]", "<span class='SubHeadStyle'>Closure</span>")
-                        html = html.Replace("[WoundDescr]", oClos.ToString)
+                        html = html.Replace("[WoundDescr]", ClosureHtml.ToString)
 
                     Else
                         html = html.Replace("[Head WoundDescr]", "")
@@ -440,22 +429,18 @@ Partial Public Class PR_CallFroms
                 End If
 
                 Dim imgstbl As New DataTable
-                imgs.Clear()
                 imgstbl = objOperationNotesBLL.GetSavedImages(CLng(Val(Request("OT_CODE"))), 0)
                 If imgstbl.Rows.Count > 0 AndAlso IsSinglePathSegment(Request("Pt_no")) Then
 
-                    Dim saveDirectory As HospitalSettingsDto = New HospitalSettingsDto()
+                    Dim objHospitalSettings As HospitalSettingsDto = New HospitalSettingsDto()
                     Dim objSettingBLL As SettingsBLL = New SettingsBLL
-                    saveDirectory = objSettingBLL.GetHospitalSettings()
+                    objHospitalSettings = objSettingBLL.GetHospitalSettings()
                     Dim WebImagePath As String = ""
                     imgs.AppendLine("<table class='TableData FS11 ' style='width:100%;'>")
 
-                    inc = 0
-
                     For Each dr As DataRow In imgstbl.Rows
-                        inc += 1
                         imgs.AppendLine("<tr>")
-                        WebImagePath = saveDirectory.WebImagePath & "/" & Request("Pt_no") & "/" & dr("Phy_DESC") & "/" & dr("FILENAME")
+                        WebImagePath = objHospitalSettings.WebImagePath & "/" & Request("Pt_no") & "/" & dr("Phy_DESC") & "/" & dr("FILENAME")
                         imgs.AppendLine("<td class='TableData'><img src='" + GetImageDataAsBase64(WebImagePath) + "' /></td>")
                         imgs.AppendLine("</tr>")
                     Next
@@ -496,7 +481,7 @@ Partial Public Class PR_CallFroms
             End If
 
         Catch Ex As Exception
-            objGI.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & Ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, Ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & Ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, Ex, "", "")
         End Try
     End Sub
 
