@@ -19,21 +19,13 @@ Partial Class PR_CallFroms
     Sub LoadBradenRiskAssessment()
         Try
             Dim objBLL As New InPatientBLL
-            Dim dtH As New DataTable
-            Dim dtT As New DataTable
-            Dim dt As New DataTable
             Dim dtPatientInfo As New DataTable
-            Dim DetailDiv As String = ""
 
-            Dim objInfusionTransfusionDto As New InfusionTransfusionDto
-            Dim objInfusionTransfusionBLL As New InfusionTransfusionBLL
             Dim PageBody As New System.Text.StringBuilder
-            Dim ObjGen As GenFunction
+            Dim ObjGen As New GenFunction
 
-            ObjGen = New GenFunction
             Dim strPrintHtml As String = ""
-            Dim TblCommonAssesment As String
-            Dim TblPatientInfo As String
+            Dim TblTitle As String
             ' The template is read from the Html folder under the application root. It must
             ' contain the placeholders [Title_Head], [tableIPPatientInfo], [AdditionalInfo] and
             ' [DetailsLink]. String.Replace makes no change when a placeholder is missing, so that
@@ -46,17 +38,15 @@ Partial Class PR_CallFroms
             ' inserted afterwards are not decoded.
             strPrintHtml = Server.HtmlDecode(TextReader.ReadToEnd())
             TextReader.Close()
-            TblCommonAssesment = "<table width='100%' border='0' class='HeadStyle' align='center' cellspacing='0' cellpadding='5'><tbody><tr>"
-            TblCommonAssesment = TblCommonAssesment & "<td class='HeadStyle' style='text-align: center;' width='100%'>"
-            TblCommonAssesment = TblCommonAssesment & "<strong>Braden Risk Assessment</strong>"
-            TblCommonAssesment = TblCommonAssesment & " </td></tr></tbody></table>"
+            TblTitle = "<table width='100%' border='0' class='HeadStyle' align='center' cellspacing='0' cellpadding='5'><tbody><tr>"
+            TblTitle = TblTitle & "<td class='HeadStyle' style='text-align: center;' width='100%'>"
+            TblTitle = TblTitle & "<strong>Braden Risk Assessment</strong>"
+            TblTitle = TblTitle & " </td></tr></tbody></table>"
 
-            strPrintHtml = strPrintHtml.Replace("[Title_Head]", TblCommonAssesment)
+            strPrintHtml = strPrintHtml.Replace("[Title_Head]", TblTitle)
 
             '--------------------------Patient Info Start----------------------------'
-            TblPatientInfo = ""
-            TblPatientInfo = GenerateIpPatientInfo("")
-            strPrintHtml = strPrintHtml.Replace("[tableIPPatientInfo]", TblPatientInfo)
+            strPrintHtml = strPrintHtml.Replace("[tableIPPatientInfo]", GenerateIpPatientInfo(""))
             ' The hospital header is filled from the same page template text before the details
             ' are added.
             ObjGen.HospitalInformation(strPrintHtml, "")
@@ -121,16 +111,15 @@ Partial Class PR_CallFroms
             ' ''----------Additinal Patient Info End--------------------'
 
             Dim objInPatientBLL As New InPatientBLL
-            Dim dtBrdenDate As New DataTable
-            Dim dvPrimaryPhysician As New DataView
-            Dim dvDailyNotes As New DataView
+            Dim dtBradenDates As New DataTable
+            Dim dvBradenDates As New DataView
             Dim HeadStyle As String = ""
 
             ' When this query returns no rows, the whole table is skipped. The page then shows
             ' only the header and an empty div.
-            dtBrdenDate = objInPatientBLL.GetIPBARDENdates(Request("IP_NO").Trim.ToString)
+            dtBradenDates = objInPatientBLL.GetIPBARDENdates(Request("IP_NO").Trim.ToString)
 
-            If dtBrdenDate.Rows.Count > 0 Then
+            If dtBradenDates.Rows.Count > 0 Then
                 PageBody.AppendLine("<table cellpadding='2px' cellspacing=0 class='TableData' style='width:100%;'>")
                 PageBody.AppendLine("<tr>")
                 ' colspan 17 is two label columns plus five dates times three shifts (2 + 5 × 3 =
@@ -146,8 +135,8 @@ Partial Class PR_CallFroms
                 PageBody.AppendLine("<th class='TableHead'  align='left;'  style='text-align:left;background:transparent;border-right:1px solid silver;border-top:0px solid silver;color:navy;' >Date of Assessment</th>")
                 ' The same date list drives every section. Column i in each header and score row
                 ' refers to the same date.
-                dvDailyNotes = dtBrdenDate.DefaultView
-                dvDailyNotes.Sort = "BR_DATE desc"
+                dvBradenDates = dtBradenDates.DefaultView
+                dvBradenDates.Sort = "BR_DATE desc"
                 ''---------------
 
                 For i As Integer = 0 To 4
@@ -171,17 +160,17 @@ Partial Class PR_CallFroms
                     ' Five date slots are always drawn. When fewer assessment dates exist, the
                     ' missing slots still emit three empty cells, so every row keeps 17 columns.
                     ' For example, with two dates, slots 2, 3 and 4 come out blank.
-                    If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
+                    If (i <= dvBradenDates.Table.Rows.Count - 1) Then
                         ' BR_DATE is converted to Date implicitly. A null or non-date value throws
                         ' here, and the error goes to the Catch block, which leaves the page
                         ' without its body.
-                        Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
+                        Dim AssessmentDate As Date = dvBradenDates(i)("BR_DATE")
                         ' The date is split over three cells: two-digit day, two-digit month and
                         ' two-digit year. These three cells sit above the M, E and N shift cells
                         ' for the same date.
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "dd") & "</th>")
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "MM") & "</th>")
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "yy") & "</th>")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "dd") & "</th>")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "MM") & "</th>")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "yy") & "</th>")
                     Else
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
@@ -256,8 +245,8 @@ Partial Class PR_CallFroms
                             Case 4
                                 HeadStyle = "#F4FBE8;"
                         End Select
-                        If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
+                        If (i <= dvBradenDates.Table.Rows.Count - 1) Then
+                            Dim AssessmentDate As Date = dvBradenDates(i)("BR_DATE")
                             Dim dtBradCategoryScore As New DataTable
                             ' Each score lookup passes the row's visible label as the match key
                             ' together with the field name "BRN_DESC", so any change to the label
@@ -265,7 +254,7 @@ Partial Class PR_CallFroms
                             ' found. The shift codes M, E and N must stay in that order, because
                             ' they fill the three cells under the M, E and N headers for the same
                             ' date.
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "M", BRT_BRAD_TYPE_DESC, "BRN_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "M", BRT_BRAD_TYPE_DESC, "BRN_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 ' Values from the database are HTML-encoded before they go into
                                 ' the markup. The fixed labels are written as they are.
@@ -275,7 +264,7 @@ Partial Class PR_CallFroms
                             End If
 
                             dtBradCategoryScore = New DataTable
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "E", BRT_BRAD_TYPE_DESC, "BRN_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "E", BRT_BRAD_TYPE_DESC, "BRN_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Server.HtmlEncode(dtBradCategoryScore.Rows(0)("BRN_score").ToString()) & "</th>")
                             Else
@@ -283,7 +272,7 @@ Partial Class PR_CallFroms
                             End If
 
                             dtBradCategoryScore = New DataTable
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "N", BRT_BRAD_TYPE_DESC, "BRN_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "N", BRT_BRAD_TYPE_DESC, "BRN_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Server.HtmlEncode(dtBradCategoryScore.Rows(0)("BRN_score").ToString()) & "</th>")
                             Else
@@ -312,8 +301,6 @@ Partial Class PR_CallFroms
                 ' The date header is repeated for the intervention section. Its five slots use the
                 ' same colours and the same row order, so the intervention columns line up with
                 ' the date header.
-                dvDailyNotes = dtBrdenDate.DefaultView
-                dvDailyNotes.Sort = "BR_DATE desc"
                 ''---------------
 
                 For i As Integer = 0 To 4
@@ -331,11 +318,11 @@ Partial Class PR_CallFroms
                             HeadStyle = "#F4FBE8;"
                     End Select
 
-                    If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                        Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "dd") & "</th>")
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "MM") & "</th>")
-                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(TempFistEffd, "yy") & "</th>")
+                    If (i <= dvBradenDates.Table.Rows.Count - 1) Then
+                        Dim AssessmentDate As Date = dvBradenDates(i)("BR_DATE")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "dd") & "</th>")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "MM") & "</th>")
+                        PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Format(AssessmentDate, "yy") & "</th>")
                     Else
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
                         PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
@@ -379,7 +366,7 @@ Partial Class PR_CallFroms
                 Dim dtN As New System.Data.DataTable
 
                 'Back Care & Position changes
-                Dim vTim As Integer = 0
+                Dim TurnHour As Integer = 0
                 For p As Integer = 0 To 5
                     PageBody.AppendLine("<tr>")
                     ' The serial number "1" and the image appear only on the first turning row,
@@ -390,10 +377,10 @@ Partial Class PR_CallFroms
                         PageBody.AppendLine("<th class='TableHead' rowspan=""6"" align='center' style='width:5px;background:transparent;border-right:1px solid silver;border-left:1px solid silver;border-top:0px solid silver;color:navy;'>" & "1" & "</th>")
                         PageBody.AppendLine("<th class='TableHead' rowspan=""6""  align='center;'  style='background:transparent;border-right:1px solid silver;border-top:0px solid silver;color:navy;' >" & "<img style='width:40%;' src='../img/TPM.png' />" & "</th>")
                     End If
-                    ' vTim goes up by 2 before each of the six rows, so every filled cell is
+                    ' TurnHour goes up by 2 before each of the six rows, so every filled cell is
                     ' prefixed with 2, 4, 6, 8, 10 and then 12 for rows 0 to 5. The same prefix is
                     ' used in all fifteen cells of a row.
-                    vTim = vTim + 2
+                    TurnHour = TurnHour + 2
                     For i As Integer = 0 To 4
                         HeadStyle = ""
                         Select Case i
@@ -409,19 +396,19 @@ Partial Class PR_CallFroms
                                 HeadStyle = "#F4FBE8;"
                         End Select
 
-                        If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
+                        If (i <= dvBradenDates.Table.Rows.Count - 1) Then
+                            Dim AssessmentDate As Date = dvBradenDates(i)("BR_DATE")
 
                             dtM = New DataTable
                             ' All three shifts use the same fixed key, "Back Care & Position
                             ' changes", together with the field name "TURNDESC". Only the date and
                             ' the shift code change between these calls.
-                            dtM = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "M", "Back Care & Position changes", "TURNDESC")
+                            dtM = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "M", "Back Care & Position changes", "TURNDESC")
                             dtE = New DataTable
-                            dtE = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "E", "Back Care & Position changes", "TURNDESC")
+                            dtE = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "E", "Back Care & Position changes", "TURNDESC")
 
                             dtN = New DataTable
-                            dtN = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "N", "Back Care & Position changes", "TURNDESC")
+                            dtN = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "N", "Back Care & Position changes", "TURNDESC")
 
                             ' A shift with no result row gets one empty cell. Each date therefore
                             ' still contributes exactly three cells.
@@ -431,7 +418,7 @@ Partial Class PR_CallFroms
                                 ' columns. With fewer columns the index throws, the Catch block
                                 ' logs the error, and the page body is never assigned.
                                 If Not IsDBNull(dtM.Rows(0)(p + 1)) Then
-                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtM.Rows(0)(p + 1).ToString().Trim()) & "</th>")
+                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & TurnHour.ToString() & " / " & Server.HtmlEncode(dtM.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
                                 End If
@@ -441,7 +428,7 @@ Partial Class PR_CallFroms
 
                             If (dtE.Rows.Count > 0) Then
                                 If Not IsDBNull(dtE.Rows(0)(p + 1)) Then
-                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtE.Rows(0)(p + 1).ToString().Trim()) & "</th>")
+                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & TurnHour.ToString() & " / " & Server.HtmlEncode(dtE.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
                                 End If
@@ -451,7 +438,7 @@ Partial Class PR_CallFroms
 
                             If (dtN.Rows.Count > 0) Then
                                 If Not IsDBNull(dtN.Rows(0)(p + 1)) Then
-                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & vTim.ToString() & " / " & Server.HtmlEncode(dtN.Rows(0)(p + 1).ToString().Trim()) & "</th>")
+                                    PageBody.AppendLine("<th class='TableHead'  align='center' nowrap style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & TurnHour.ToString() & " / " & Server.HtmlEncode(dtN.Rows(0)(p + 1).ToString().Trim()) & "</th>")
                                 Else
                                     PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'></th>")
                                 End If
@@ -507,13 +494,13 @@ Partial Class PR_CallFroms
                             Case 4
                                 HeadStyle = "#F4FBE8;"
                         End Select
-                        If (i <= dvDailyNotes.Table.Rows.Count - 1) Then
-                            Dim TempFistEffd As Date = dvDailyNotes(i)("BR_DATE")
+                        If (i <= dvBradenDates.Table.Rows.Count - 1) Then
+                            Dim AssessmentDate As Date = dvBradenDates(i)("BR_DATE")
                             Dim dtBradCategoryScore As New DataTable
                             ' The intervention label is also the lookup key, used with the field
                             ' name "NUR_DESC". Changing the wording of a label changes which score
                             ' is found.
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "M", NUR_DESC, "NUR_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "M", NUR_DESC, "NUR_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Server.HtmlEncode(dtBradCategoryScore.Rows(0)("NUR_score").ToString()) & "</th>")
                             Else
@@ -521,7 +508,7 @@ Partial Class PR_CallFroms
                             End If
 
                             dtBradCategoryScore = New DataTable
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "E", NUR_DESC, "NUR_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "E", NUR_DESC, "NUR_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Server.HtmlEncode(dtBradCategoryScore.Rows(0)("NUR_score").ToString()) & "</th>")
                             Else
@@ -529,7 +516,7 @@ Partial Class PR_CallFroms
                             End If
 
                             dtBradCategoryScore = New DataTable
-                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, TempFistEffd, "N", NUR_DESC, "NUR_DESC")
+                            dtBradCategoryScore = objInPatientBLL.GetIPBARDENcategoryScore(Request("IP_NO").Trim.ToString, AssessmentDate, "N", NUR_DESC, "NUR_DESC")
                             If dtBradCategoryScore.Rows.Count > 0 Then
                                 PageBody.AppendLine("<th class='TableHead'  align='center' style='background-color:" & HeadStyle & "border-right:1px solid silver;border-top:0px solid silver;color:navy;'>" & Server.HtmlEncode(dtBradCategoryScore.Rows(0)("NUR_score").ToString()) & "</th>")
                             Else

@@ -17,18 +17,12 @@ Partial Class PR_CallFroms
         Try
 
             Dim ipBll As New InPatientBLL
-            Dim BloodDt As DataTable = New DataTable
-            Dim udifDt As DataTable = New DataTable
             Dim IPAddDt As DataTable = New DataTable
             Dim IpasDt As DataTable = New DataTable
 
-            Dim docName As String = ""
-
-            Dim VitaleDto As New InfusionTransfusionDto
-            Dim VitalBll As New InfusionTransfusionBLL
             Dim AssStrBuild As New StringBuilder
             Dim fun As New GenFunction
-            Dim ipHistoryData As String = ""
+            Dim ipAssessmentHtml As String = ""
             ' The template sits under the application root in the Html folder. MapPath("~")
             ' returns a physical path with no trailing separator, so the backslash is added here.
             Dim InitialAssessmentFilePath As String = Server.MapPath("~") & "\Html\"
@@ -37,16 +31,13 @@ Partial Class PR_CallFroms
             ' The whole template is HTML-decoded before any placeholder is filled. Values inserted
             ' later are therefore not decoded again, and the entities produced by HtmlEncode below
             ' reach the page intact.
-            ipHistoryData = Server.HtmlDecode(readerAssessmentInit.ReadToEnd)
+            ipAssessmentHtml = Server.HtmlDecode(readerAssessmentInit.ReadToEnd)
             readerAssessmentInit.Close()
 
-            Dim ipPatientInfo As String
-
-            ipPatientInfo = GenerateIpPatientInfo("")
             ' The patient header goes in first, before HospitalInformation is called on the same
             ' string.
-            ipHistoryData = ipHistoryData.Replace("[tableIPPatientInfo]", ipPatientInfo)
-            fun.HospitalInformation(ipHistoryData, "")
+            ipAssessmentHtml = ipAssessmentHtml.Replace("[tableIPPatientInfo]", GenerateIpPatientInfo(""))
+            fun.HospitalInformation(ipAssessmentHtml, "")
 
             ' Request("IP_NO") uses the combined HttpRequest indexer, which searches QueryString,
             ' Form, Cookies and ServerVariables in that order. The same key is used again for the
@@ -86,10 +77,10 @@ Partial Class PR_CallFroms
             ' section, even when no assessment row exists, so the open and close must stay paired.
             If AdditionalInfo.Trim.Length > 0 Then
 
-                ipHistoryData = ipHistoryData.Replace("[AdditionalInfo]", AdditionalInfo)
+                ipAssessmentHtml = ipAssessmentHtml.Replace("[AdditionalInfo]", AdditionalInfo)
                 AssStrBuild.AppendLine("<div  style=' '>")
             Else
-                ipHistoryData = ipHistoryData.Replace("[AdditionalInfo]", "")
+                ipAssessmentHtml = ipAssessmentHtml.Replace("[AdditionalInfo]", "")
                 AssStrBuild.AppendLine("<div  style=' '>")
             End If
             ' Only row 0 of the "admission" assessment is used. With no rows, [DetailsLink]
@@ -350,7 +341,7 @@ Partial Class PR_CallFroms
                 ' so image 0 is always written, and the loop stops after I = 5. The image path is
                 ' relative to the page URL, one folder up into PR/PainScores.
                 Dim I As Integer = 0
-                Dim PainScore As String
+                Dim PainScoreImage As String
                 Do
                     AssStrBuild.AppendLine("<td>")
                     If Not IsDBNull(IpasDt.Rows(0).Item("NAN_PAINSCORE")) Then
@@ -358,19 +349,19 @@ Partial Class PR_CallFroms
                         ' or empty score gives 0 and highlights image 0. A fractional score such
                         ' as "3.5" matches no integer, so every image stays dimmed.
                         If Val(IpasDt.Rows(0).Item("NAN_PAINSCORE").ToString.Trim) = I Then
-                            PainScore = "../PR/PainScores/" + I.ToString.Trim + ".png"
-                            AssStrBuild.AppendLine("<img style='vertical-align:middle;' src='" & PainScore & "' />")
+                            PainScoreImage = "../PR/PainScores/" + I.ToString.Trim + ".png"
+                            AssStrBuild.AppendLine("<img style='vertical-align:middle;' src='" & PainScoreImage & "' />")
                         Else
-                            PainScore = "../PR/PainScores/" + I.ToString.Trim + ".png"
+                            PainScoreImage = "../PR/PainScores/" + I.ToString.Trim + ".png"
                             ' Images that do not match the score are drawn at 40% opacity. Both
                             ' the CSS opacity and the legacy alpha filter are set.
-                            AssStrBuild.AppendLine("<img style='vertical-align:middle;opacity: 0.4;filter: alpha(opacity=40);' src='" & PainScore & "' />")
+                            AssStrBuild.AppendLine("<img style='vertical-align:middle;opacity: 0.4;filter: alpha(opacity=40);' src='" & PainScoreImage & "' />")
 
                         End If
                     Else
                         ' With a DBNull score, all six images are dimmed and none is highlighted.
-                        PainScore = "../PR/PainScores/" + I.ToString.Trim + ".png"
-                        AssStrBuild.AppendLine("<img style='vertical-align:middle;opacity: 0.4;filter: alpha(opacity=40);' src='" & PainScore & "' />")
+                        PainScoreImage = "../PR/PainScores/" + I.ToString.Trim + ".png"
+                        AssStrBuild.AppendLine("<img style='vertical-align:middle;opacity: 0.4;filter: alpha(opacity=40);' src='" & PainScoreImage & "' />")
                     End If
                     AssStrBuild.AppendLine("</td>")
                     I = I + 1
@@ -432,8 +423,7 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(IpasDt.Rows(0).Item("NAC_NUTRITYPE")) Then
                     ' The three nutrition parts are joined with " - ". Any DBNull part renders
                     ' empty, so an absent remark still leaves a trailing " - ".
-                    Dim strtage As String = "<font color='red'>&nbsp;:  </font> &nbsp;" & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRITYPE").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICAT").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICATREM").ToString.Trim)
-                    AssStrBuild.AppendLine(strtage)
+                    AssStrBuild.AppendLine("<font color='red'>&nbsp;:  </font> &nbsp;" & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRITYPE").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICAT").ToString.Trim) & " - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_NUTRICATREM").ToString.Trim))
                 Else
                     AssStrBuild.AppendLine(": --")
                 End If
@@ -514,8 +504,7 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(IpasDt.Rows(0).Item("NAC_VITALS")) Then
                     ' The fluid balance is shown only inside the vital-signs branch and has no
                     ' null check of its own. A DBNull there renders as "[ Fluid Balance -  ]".
-                    Dim strRecord As String = "<font color='red'>&nbsp;:  </font> &nbsp;" & "[ Vital Signs - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_VITALS").ToString.Trim) & " ] and " & "[ Fluid Balance - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_FLUIDBAL").ToString.Trim) & " ]"
-                    AssStrBuild.AppendLine(strRecord)
+                    AssStrBuild.AppendLine("<font color='red'>&nbsp;:  </font> &nbsp;" & "[ Vital Signs - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_VITALS").ToString.Trim) & " ] and " & "[ Fluid Balance - " & Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_FLUIDBAL").ToString.Trim) & " ]")
                 Else
                     AssStrBuild.AppendLine(": --")
                 End If
@@ -525,7 +514,7 @@ Partial Class PR_CallFroms
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
 
-                Dim strRecration As String
+                Dim strRecreation As String
 
                 AssStrBuild.AppendLine("<tr style=''>")
                 AssStrBuild.AppendLine("<td colspan='2' style='width:20%;text-align:left;color:Maroon;padding-top:10px;padding-bottom:10px;'>")
@@ -534,12 +523,12 @@ Partial Class PR_CallFroms
                 AssStrBuild.AppendLine("<td  colspan='4' style='width:1%;text-align:left;padding-top:10px;padding-bottom:10px;'>")
                 If Not IsDBNull(IpasDt.Rows(0).Item("NAC_RECREATION")) Then
                     ' Same pipe-list formatting as Vulnerability, prefixed with the red colon.
-                    strRecration = Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_RECREATION").ToString.Trim).Replace("|", ", ")
-                    If strRecration.LastIndexOf(", ") > 0 Then
-                        strRecration = strRecration.Insert(strRecration.LastIndexOf(", "), " and ")
+                    strRecreation = Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_RECREATION").ToString.Trim).Replace("|", ", ")
+                    If strRecreation.LastIndexOf(", ") > 0 Then
+                        strRecreation = strRecreation.Insert(strRecreation.LastIndexOf(", "), " and ")
                     End If
-                    strRecration = strRecration.Replace(" and , ", " and ") + "."
-                    AssStrBuild.AppendLine("<font color='red'>&nbsp;:  </font> &nbsp;" & strRecration)
+                    strRecreation = strRecreation.Replace(" and , ", " and ") + "."
+                    AssStrBuild.AppendLine("<font color='red'>&nbsp;:  </font> &nbsp;" & strRecreation)
                 Else
                     AssStrBuild.AppendLine(": --")
                 End If
@@ -570,7 +559,7 @@ Partial Class PR_CallFroms
                 AssStrBuild.AppendLine("</td>")
                 AssStrBuild.AppendLine("<td></td>")
                 AssStrBuild.AppendLine("</tr>")
-                Dim strPress As String
+                Dim strPresence As String
                 AssStrBuild.AppendLine("<tr style=''>")
                 AssStrBuild.AppendLine("<td colspan='2' style='width:20%;text-align:left;color:Maroon;padding-top:10px;padding-bottom:10px;'>")
                 AssStrBuild.AppendLine("Presence of")
@@ -579,15 +568,15 @@ Partial Class PR_CallFroms
                 If Not IsDBNull(IpasDt.Rows(0).Item("NAC_PRESENCEOF")) Then
                     ' Same pipe-list formatting as Vulnerability. Here the result is placed in a
                     ' nested one-row table that holds its own colon cell.
-                    strPress = Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_PRESENCEOF").ToString.Trim).Replace("|", ", ")
-                    If strPress.LastIndexOf(", ") > 0 Then
-                        strPress = strPress.Insert(strPress.LastIndexOf(", "), " and ")
+                    strPresence = Server.HtmlEncode(IpasDt.Rows(0).Item("NAC_PRESENCEOF").ToString.Trim).Replace("|", ", ")
+                    If strPresence.LastIndexOf(", ") > 0 Then
+                        strPresence = strPresence.Insert(strPresence.LastIndexOf(", "), " and ")
                     End If
-                    strPress = strPress.Replace(" and , ", " and ") + "."
+                    strPresence = strPresence.Replace(" and , ", " and ") + "."
                     AssStrBuild.AppendLine("<table style='width:100%;margin-top:10px;margin-bottom:10px;'>")
                     AssStrBuild.AppendLine("<tr style=''>")
                     AssStrBuild.AppendLine("<td class='TableData' style='text-align:left;color:red;'>" + "&nbsp;:&nbsp;" + "</td>")
-                    AssStrBuild.AppendLine("<td class='TableData' style='text-align:left;'>" + strPress + "</td>")
+                    AssStrBuild.AppendLine("<td class='TableData' style='text-align:left;'>" + strPresence + "</td>")
                     AssStrBuild.AppendLine("</tr>")
                     AssStrBuild.AppendLine("</table>")
                 Else
@@ -660,8 +649,7 @@ Partial Class PR_CallFroms
                 ' The entered user is the only trailing row that is always shown. A DBNull name
                 ' falls back to ": --".
                 If Not IsDBNull(IpasDt.Rows(0).Item("USER_NAME")) Then
-                    Dim nacVitals As String = "<font color='red'>&nbsp;:  </font> &nbsp;" + "<font weight= 'bold'>" + Server.HtmlEncode(IpasDt.Rows(0).Item("USER_NAME").ToString.Trim) + " </font>"
-                    AssStrBuild.AppendLine(nacVitals)
+                    AssStrBuild.AppendLine("<font color='red'>&nbsp;:  </font> &nbsp;" + "<font weight= 'bold'>" + Server.HtmlEncode(IpasDt.Rows(0).Item("USER_NAME").ToString.Trim) + " </font>")
                 Else
                     AssStrBuild.AppendLine(": --")
                 End If
@@ -679,11 +667,11 @@ Partial Class PR_CallFroms
             ' All detail markup, including the wrapper div, replaces the single [DetailsLink]
             ' placeholder. Data values were HTML-encoded before being added, and labels and tags
             ' are literal.
-            ipHistoryData = ipHistoryData.Replace("[DetailsLink]", AssStrBuild.ToString())
+            ipAssessmentHtml = ipAssessmentHtml.Replace("[DetailsLink]", AssStrBuild.ToString())
 
             ' InnerHtml renders the assembled string as markup. The div is set only after every
             ' replacement has succeeded.
-            PatientRecordDiv.InnerHtml = ipHistoryData
+            PatientRecordDiv.InnerHtml = ipAssessmentHtml
 
         Catch ex As Exception
 

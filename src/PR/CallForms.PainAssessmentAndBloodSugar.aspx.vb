@@ -26,13 +26,7 @@ Partial Class PR_CallFroms
         Try
             Dim bll As New InPatientBLL()
 
-            Dim dtmain As New DataTable
-            Dim dtHospInfo As New DataTable
             Dim dtHead As New DataTable
-            Dim dtBirth As New DataTable
-            Dim strHead As String = ""
-            Dim infoDto As New InfusionTransfusionDto()
-            Dim infoBll As New InfusionTransfusionBLL()
             Dim comSource As System.Text.StringBuilder = New System.Text.StringBuilder()
 
             Dim genFun As GenFunction = New GenFunction()
@@ -54,10 +48,8 @@ Partial Class PR_CallFroms
             strHeader = strHeader & "  <td class='HeadStyle' style='text-align: center;' width='92%'>"
             strHeader = strHeader & "  <strong>Pain Assessment</strong> </td></tr></table>"
             strSource = strSource.Replace("[Title_Head]", strHeader)
-            strHeader = ""
 
             'Patient Information
-            strHeader = ""
             strHeader = GenerateIpPatientInfo("")
 
             ' String.Replace does nothing when a placeholder is absent from the template, so a
@@ -230,8 +222,6 @@ Partial Class PR_CallFroms
                     comSource.AppendLine("<td class='TableData' style='text-align:left;border-right:1px solid silver;'>" & Server.HtmlEncode(dr("USC_NAME").ToString()) & "</td>")
 
                     comSource.AppendLine("</tr>")
-                    painSlno = 0
-                    painCnt = 0
                 Next
                 comSource.AppendLine("</table>")
             End If
@@ -264,13 +254,7 @@ Partial Class PR_CallFroms
         Try
             Dim bll As New InPatientBLL()
 
-            Dim dtmain As New DataTable
-            Dim dtHospInfo As New DataTable
             Dim dtHead As New DataTable
-            Dim dtBirth As New DataTable
-            Dim strHead As String = ""
-            Dim infoDto As New InfusionTransfusionDto()
-            Dim infoBll As New InfusionTransfusionBLL()
             Dim comSource As System.Text.StringBuilder = New System.Text.StringBuilder()
 
             Dim genFun As GenFunction = New GenFunction()
@@ -286,10 +270,8 @@ Partial Class PR_CallFroms
             strHeader = strHeader & "  <td class='HeadStyle' style='text-align: center;' width='92%'>"
             strHeader = strHeader & "  <strong>Blood Sugar Chart</strong> </td></tr></table>"
             strSource = strSource.Replace("[Title_Head]", strHeader)
-            strHeader = ""
 
             'Patient Information
-            strHeader = ""
             strHeader = GenerateIpPatientInfo("")
 
             strSource = strSource.Replace("[tableIPPatientInfo]", strHeader)
@@ -357,7 +339,6 @@ Partial Class PR_CallFroms
             Dim bllClinical As New InPatientBLL()
             Dim dtClinical As New DataTable()
             Dim dvClinical As New DataView()
-            Dim dvInter As New DataView()
             ' Trim on a missing IP_NO throws here, and the outer handler catches it.
             dtClinical = bllClinical.GetIPBloodSugarDetails(Request("IP_NO").Trim().ToString())
 
@@ -393,8 +374,8 @@ Partial Class PR_CallFroms
                 ' Newest readings come first. The day grouping below depends on this sort, because
                 ' same-day rows must be adjacent for the previous-row comparison to work.
                 dvClinical.Sort = "BSC_DATE desc"
-                Dim tm As String = ""
-                Dim dis As String = ""
+                Dim currentDay As String = ""
+                Dim dateText As String = ""
                 Dim slno = 0
                 For Each dr As DataRow In dvClinical.ToTable().Rows
                     slno = slno + 1
@@ -402,23 +383,23 @@ Partial Class PR_CallFroms
                     ' on the same day show a ditto mark. Comparison uses the dd/MM/yyyy string, so
                     ' readings at different times on one day count as the same day.
                     If slno = 1 Then
-                        tm = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy")
-                        dis = tm
+                        currentDay = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy")
+                        dateText = currentDay
                     Else
-                        If tm = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy") Then
+                        If currentDay = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy") Then
                             ' The ditto mark is padded with non-breaking spaces and emitted
                             ' unencoded so the spaces survive HTML whitespace collapsing.
-                            dis = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;,,"
+                            dateText = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;,,"
                         Else
-                            tm = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy")
-                            dis = tm
+                            currentDay = genFun.GetDateString(dr("BSC_DATE"), "dd/MM/yyyy")
+                            dateText = currentDay
                         End If
                     End If
                     comSource.AppendLine("<tr>")
                     comSource.AppendLine("<td class='TableData' style='border-right:1px dotted silver;border-left:1px dotted silver; padding: 5px;'>" & slno & "</td>")
-                    ' dis holds either a formatted date or the fixed ditto markup, never database
+                    ' dateText holds either a formatted date or the fixed ditto markup, never database
                     ' text. This is why it is inserted without HtmlEncode, unlike the other cells.
-                    comSource.AppendLine("<td class='TableData' style='text-align:left;border-right:1px dotted silver;padding: 5px;'>" & dis & "</td>")
+                    comSource.AppendLine("<td class='TableData' style='text-align:left;border-right:1px dotted silver;padding: 5px;'>" & dateText & "</td>")
                     ' TIME_TYPE and RES_TIME fill the two sub-columns under the spanning Time
                     ' header, and INSU_TYPE and INSU_DOSE fill those under Insulin. Keep this
                     ' order in step with the second header row.

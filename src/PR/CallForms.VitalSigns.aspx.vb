@@ -11,14 +11,8 @@ Partial Class PR_CallFroms
     ''' </summary>
     Public Sub LoadVitalInfo()
         Try
-            Dim objInPatientBll As New Cylaza.Mediware.CAS.Domain.InPatientBLL
-            Dim dtInPatientData As New DataTable
             Dim dtIpVitalsign As New DataTable
-            Dim dtPostOperativeProgressNote As New DataTable
 
-            Dim sFolderName As String = ""
-            Dim objInfusiontransfusionDto As New Cylaza.Mediware.CAS.Core.InfusionTransfusionDto
-            Dim objInfusiontransfusionBll As New Cylaza.Mediware.CAS.Domain.InfusionTransfusionBLL
             Dim strBuilder As New StringBuilder
             Dim objGenfun As New GenFunction
             Dim strIpPatientInfo As String = ""
@@ -28,7 +22,7 @@ Partial Class PR_CallFroms
 
             ' The template is read from Html\vitals.htm under the application root. If the file is
             ' missing, the exception ends up in the catch block below.
-            Dim physicalPath As String = Server.MapPath("~") + "\" + "Html" + "\"
+            Dim physicalPath As String = Server.MapPath("~") & "\Html\"
             Dim fileThisFile As System.IO.FileInfo
             fileThisFile = New System.IO.FileInfo(physicalPath + "vitals.htm")
             Dim objstreamreader As System.IO.StreamReader
@@ -46,10 +40,6 @@ Partial Class PR_CallFroms
 
 
             Dim objIpVitalSignsBll As New IPVitalSignsBLL
-            Dim objIPConsultBLL As New IPConsultBLL
-            Dim ipConsult As New DataTable
-            Dim dvIpVitalsign As New DataView
-            Dim IPConsultDto As New IPConsultDto
             ' This outer div is always written and closed, so [DetailsLink] gets a wrapper even
             ' when there are no readings.
             strBuilder.AppendLine("<div  style='margin:auto;'>")
@@ -100,11 +90,9 @@ Partial Class PR_CallFroms
                     strBuilder.AppendLine("<td class='TableHead' title='Abdominal Girth'>A G <br>(cm)</td>")
                     strBuilder.AppendLine("<td class='TableHead' style='Width:10%'>Bowel Washing</td>")
                     strBuilder.AppendLine("</tr>")
-                    Dim count As Integer = 0
                     ' One table row is written per reading, in the order GetIPPatientVitals
                     ' returns them. No sorting is done here.
                     For Each drIpvitalsign As DataRow In dtIpVitalsign.Rows
-                        count += 1
 
                         strBuilder.AppendLine("<tr>")
                         strBuilder.AppendLine("<td style='color:navy;' class='TableData'>")
