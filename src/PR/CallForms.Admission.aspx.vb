@@ -14,10 +14,10 @@ Partial Public Class PR_CallFroms
     Private Function AdmissionEntries(ByVal PatNo As String) As String
         Try
             Dim ipDetails As New InPatientBLL
-            Dim AddmissionDt As New DataTable
+            Dim dtAdmissions As New DataTable
             Dim sb As New Text.StringBuilder
             Dim slNo As Integer = 0
-            AddmissionDt = ipDetails.GetPatientAdmissonsListForPrint(PatNo, "")
+            dtAdmissions = ipDetails.GetPatientAdmissonsListForPrint(PatNo, "")
 
             sb.AppendLine("<table class='TableData FS11 TableDataHover' style='width:100%;'>")
             sb.AppendLine("  <tr class='tr_head'>")
@@ -29,8 +29,8 @@ Partial Public Class PR_CallFroms
             sb.AppendLine("  <td><b>Date of Discharge</b></td>")
             sb.AppendLine("   </tr>")
 
-            If (AddmissionDt.Rows.Count > 0) Then
-                For Each drAdmission As DataRow In AddmissionDt.Rows
+            If (dtAdmissions.Rows.Count > 0) Then
+                For Each drAdmission As DataRow In dtAdmissions.Rows
                     slNo = slNo + 1
                     sb.AppendLine("<tr class='tr_fst_color'>")
 
@@ -38,13 +38,13 @@ Partial Public Class PR_CallFroms
                     sb.AppendLine("<td >" & slNo & "</td>")
                     sb.AppendLine("<td>" & StrConv(drAdmission("DEPARTMENTName"), VbStrConv.ProperCase) & "</td>")
                     sb.AppendLine("<td>" & StrConv(drAdmission("DoctorName"), VbStrConv.ProperCase) & "</td>")
-                    sb.AppendLine("<td>" & "" & drAdmission("IP_NO") & "</td>")
+                    sb.AppendLine("<td>" & drAdmission("IP_NO") & "</td>")
                     sb.AppendLine("<td>" & dt.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                     If Not IsDBNull(drAdmission("DischargeDate")) Then
                         dt = CDate(drAdmission("DischargeDate"))
                         sb.AppendLine("<td>" & dt.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                     Else
-                        sb.AppendLine("<td>" & "" & "</td>")
+                        sb.AppendLine("<td></td>")
                     End If
                     sb.AppendLine("</tr>")
                 Next
@@ -61,18 +61,12 @@ Partial Public Class PR_CallFroms
     End Function
     Private Sub LoadAdmissionDetails()
         Try
-            Dim InsuranceBll As New InsuranceBLL
             Dim PatientBll As New PatientBLL
-            Dim HospitalBll As New HospitalBLL
             Dim PatientAdmissionDt As New DataTable
             Dim strHTML As String = ""
-            Dim PrintContent As String = ""
             Dim ipDetails As New InPatientBLL
-            Dim consultant As New IPConsultDto
             Dim DischargeBll As New IPDischargeBLL
             Dim DiagDt As New DataTable
-            Dim DocBll As New DoctorBLL
-            Dim AdmitConsTable As New DataTable
             Dim ProvDiag As New StringBuilder
             Dim FinDiag As New StringBuilder
             Dim CauseOfDeath As New StringBuilder
@@ -83,8 +77,7 @@ Partial Public Class PR_CallFroms
             Dim ReadHtml As StreamReader = file.OpenText()
             strHTML = Server.HtmlDecode(ReadHtml.ReadToEnd())
             ReadHtml.Close()
-            Dim GenFunc As New GenFunction
-            GenFunc.HospitalInformation(strHTML, "")
+            GenFun.HospitalInformation(strHTML, "")
 
             PatientAdmissionDt = ipDetails.GetPatientAdmissonsListForPrint(Request("PT_NO"), Request("ip_no"))
             If PatientAdmissionDt.Rows.Count > 0 Then
@@ -132,17 +125,9 @@ Partial Public Class PR_CallFroms
                     Else
                         strHTML = strHTML.Replace("[Address4]", dtAdmitDetail.Rows(0)("PTC_LOADD4").ToString)
                     End If
-                    If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOPIN")) Then
-                        strHTML = strHTML.Replace("[PinCode]", dtAdmitDetail.Rows(0)("PTC_LOPIN").ToString)
-                    Else
-                        strHTML = strHTML.Replace("[PinCode]", dtAdmitDetail.Rows(0)("PTC_LOPIN").ToString)
-                    End If
+                    strHTML = strHTML.Replace("[PinCode]", dtAdmitDetail.Rows(0)("PTC_LOPIN").ToString)
 
-                    If Not IsDBNull(dtAdmitDetail.Rows(0)("BedNo")) Then
-                        strHTML = strHTML.Replace("[BedNo]", dtAdmitDetail.Rows(0)("BedNo").ToString)
-                    Else
-                        strHTML = strHTML.Replace("[BedNo]", dtAdmitDetail.Rows(0)("BedNo").ToString)
-                    End If
+                    strHTML = strHTML.Replace("[BedNo]", dtAdmitDetail.Rows(0)("BedNo").ToString)
 
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("DoctorName")) Then
                         strHTML = strHTML.Replace("[DoctorName]", StrConv(dtAdmitDetail.Rows(0)("DoctorName").ToString, VbStrConv.ProperCase))
@@ -176,11 +161,9 @@ Partial Public Class PR_CallFroms
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("Dep")) Then
                         strHTML = strHTML.Replace("[Department]", StrConv(dtAdmitDetail.Rows(0)("Dep").ToString, VbStrConv.ProperCase))
                         strHTML = strHTML.Replace("[ADepartment]", StrConv(dtAdmitDetail.Rows(0)("Dep").ToString, VbStrConv.ProperCase))
-                        strHTML = strHTML.Replace("[Department]", StrConv(dtAdmitDetail.Rows(0)("Dep").ToString, VbStrConv.ProperCase))
                     Else
                         strHTML = strHTML.Replace("[Department]", dtAdmitDetail.Rows(0)("Dep").ToString)
                         strHTML = strHTML.Replace("[ADepartment]", dtAdmitDetail.Rows(0)("Dep").ToString)
-                        strHTML = strHTML.Replace("[Department]", dtAdmitDetail.Rows(0)("Dep").ToString)
                     End If
 
                     If Not IsDBNull(dtAdmitDetail.Rows(0)("SPECIALTY")) Then
@@ -201,22 +184,10 @@ Partial Public Class PR_CallFroms
                         strHTML = strHTML.Replace("[AdmitDate]", "")
                         strHTML = strHTML.Replace("[DocDate]", "")
                     End If
-                    If Not IsDBNull(dtAdmitDetail.Rows(0)("AdmitTimeOnly")) Then
-                        strHTML = strHTML.Replace("[AdmissionTime]", dtAdmitDetail.Rows(0)("AdmitTimeOnly").ToString)
-                    Else
-                        strHTML = strHTML.Replace("[AdmissionTime]", dtAdmitDetail.Rows(0)("AdmitTimeOnly").ToString)
-                    End If
-                    If Not IsDBNull(PatientAdmissionDt.Rows(0)("IP_NO")) Then
-                        strHTML = strHTML.Replace("[IPNo]", PatientAdmissionDt.Rows(0)("IP_NO").ToString)
-                    Else
-                        strHTML = strHTML.Replace("[IPNo]", PatientAdmissionDt.Rows(0)("IP_NO").ToString)
-                    End If
+                    strHTML = strHTML.Replace("[AdmissionTime]", dtAdmitDetail.Rows(0)("AdmitTimeOnly").ToString)
+                    strHTML = strHTML.Replace("[IPNo]", PatientAdmissionDt.Rows(0)("IP_NO").ToString)
 
-                    If Not IsDBNull(dtAdmitDetail.Rows(0)("PTC_LOPHONE")) Then
-                        strHTML = strHTML.Replace("[PhoneNo]", dtAdmitDetail.Rows(0)("PTC_LOPHONE").ToString)
-                    Else
-                        strHTML = strHTML.Replace("[PhoneNo]", dtAdmitDetail.Rows(0)("PTC_LOPHONE").ToString)
-                    End If
+                    strHTML = strHTML.Replace("[PhoneNo]", dtAdmitDetail.Rows(0)("PTC_LOPHONE").ToString)
 
 
                     strHTML = strHTML.Replace("[UnitHeadSign]", "")
@@ -227,7 +198,7 @@ Partial Public Class PR_CallFroms
                     strHTML = strHTML.Replace("[SplInstructions]", "")
                     strHTML = strHTML.Replace("[DisDoctor]", "")
 
-                    'Getting Patient Daignosis details
+                    'Getting patient diagnosis details
                     DiagDt = DischargeBll.LoadDischargeDiagnosis(Request("PT_NO"), 0, PatientAdmissionDt.Rows(0)("IP_NO").ToString)
                     If DiagDt.Rows.Count > 0 Then
 
@@ -274,7 +245,6 @@ Partial Public Class PR_CallFroms
                         strHTML = strHTML.Replace("[CauseOfDeath]", "")
                     End If
                     'End
-                    strHTML = strHTML.Replace("[UnitDate]", "")
                     PatientRecordDiv.InnerHtml = strHTML
                 End If
             End If
@@ -282,7 +252,6 @@ Partial Public Class PR_CallFroms
         Catch ex As Exception
             Dim GenFun As New GenFunction
             GenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-            Exit Sub
         End Try
     End Sub
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)

@@ -10,36 +10,22 @@ Partial Class PR_CallFroms
     Inherits System.Web.UI.Page
 
     Public Sub LoadPrimaryDetails()
-        Dim objBLL As New GenFunction
-        Dim dtInfusionTransfusion As DataTable
+        Dim objGen As New GenFunction
         Dim sResult As String
         Try
-            Dim commServBLL As InPatientBLL
-            Dim dtPatientDetails As DataTable
-            Dim iPage As Integer
             Dim dtPrescription As DataTable
-            Dim objIIBLL As InfusionTransfusionBLL
-            Dim objIIDTO As InfusionTransfusionDto
-            Dim sRefDoctorCode As String
             Dim i As Integer
-            Dim sPatientName As String
+            Dim sPatientInfo As String
             Dim sDesc As String
             Dim strPath As String
-            Dim sfUpHistory As String
             Dim dtReqDate As Date
             Dim dtReqDatePrev As Date
 
-            commServBLL = New InPatientBLL
-            dtPatientDetails = New DataTable
             dtPrescription = New DataTable
-            dtInfusionTransfusion = New DataTable
-            sRefDoctorCode = ""
-            objIIDTO = New InfusionTransfusionDto
-            objIIBLL = New InfusionTransfusionBLL
 
             sResult = ""
             sDesc = ""
-            sPatientName = ""
+            sPatientInfo = ""
             strPath = Server.MapPath("~") & "\Html\"
             Dim fSB1 As New FileInfo(strPath & "DoctorsOrders.htm")
 
@@ -47,15 +33,13 @@ Partial Class PR_CallFroms
             tr1 = fSB1.OpenText
             sResult = Server.HtmlDecode(tr1.ReadToEnd())
             tr1.Close()
-            sPatientName = GenerateIpPatientInfo("")
-            sResult = sResult.Replace("[tableIPPatientInfo]", sPatientName)
-            sfUpHistory = ""
+            sPatientInfo = GenerateIpPatientInfo("")
+            sResult = sResult.Replace("[tableIPPatientInfo]", sPatientInfo)
 
-            objBLL.HospitalInformation(sResult, "")
+            objGen.HospitalInformation(sResult, "")
 
             Dim objIPConsultBLL As New IPConsultBLL
             Dim dtPatientEMR As New DataTable
-            Dim sVisitDate As String = ""
             Dim sHx As New StringBuilder
             Dim dtViewVisits As New DataView
             Dim Pageindex As Double = 0
@@ -71,12 +55,9 @@ Partial Class PR_CallFroms
             sHx.AppendLine("<div  style=''>")
 
             If dtPatientEMR.Rows.Count > 0 Then
-                iPage = 0
                 For Each drFilter As DataRow In dtPatientEMR.Rows
-                    iPage += 1
                     Dim IsAdded As Boolean = False
                     Dim oIPInvestigationBLL As New IPInvestigationBLL
-                    Dim oIPConsultDTO As New IPConsultDto
 
                     Dim dt As New DataTable
                     Dim sTempProc As String = ""
@@ -88,7 +69,7 @@ Partial Class PR_CallFroms
                         If IsAdded = False Then
                             sHx.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                             sHx.AppendLine("<table width='100%' border='0' class='SlipClass' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objBLL.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
+                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objGen.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
                             sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + drFilter("DOC_NAME") & "</td>")
                             sHx.AppendLine("</tr></table>")
                             sHx.AppendLine("</div>")
@@ -107,13 +88,13 @@ Partial Class PR_CallFroms
                     End If
                     For Each dr As DataRow In dt.Select("", "PROCNAME Asc,REQDATE desc")
                         If Not IsDBNull(dr("ReqDate")) Then
-                            objBLL.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
+                            objGen.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
                         End If
                         If dtReqDate <> dtReqDatePrev Then
                             dtReqDatePrev = dtReqDate
                             sHx.AppendLine("<tr>")
                             If Not IsDBNull(dr("ReqDate")) Then
-                                sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='4' ><u>" & objBLL.GetDateString(dr("ReqDate"), "dd/MM/yyyy hh:mm:ss tt") & "</u></td>")
+                                sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='4' ><u>" & objGen.GetDateString(dr("ReqDate"), "dd/MM/yyyy hh:mm:ss tt") & "</u></td>")
                             Else
                                 sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='4' ><u>" & """" & "</u></td>")
                             End If
@@ -140,7 +121,7 @@ Partial Class PR_CallFroms
                         sHx.AppendLine("<td class='TableData'>" & i & "</td>")
                         sHx.AppendLine("<td class='TableData' style='text-align:left;'>" & StrConv(dr("Description"), VbStrConv.ProperCase) & "</td>")
 
-                        sHx.AppendLine("<td style='word-break: break-word;' class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")))) & "</td>")
+                        sHx.AppendLine("<td style='word-break: break-word;' class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(dr("Remarks"))) & "</td>")
                         sHx.AppendLine("</tr>")
 
                     Next
@@ -151,7 +132,7 @@ Partial Class PR_CallFroms
                         If IsAdded = False Then
                             sHx.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                             sHx.AppendLine("<table width='100%' border='0' class='' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objBLL.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
+                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objGen.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
                             sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + drFilter("DOC_NAME") & "</td>")
                             sHx.AppendLine("</tr></table>")
                             sHx.AppendLine("</div>")
@@ -171,8 +152,7 @@ Partial Class PR_CallFroms
                     Dim oIPPrescriptionBLL As New IPPrescriptionBLL
                     Dim Count As Integer = 0
                     Dim iDosage As Double = 0
-                    Dim sDec As String = ""
-                    Dim dvItem As New DataView
+                    Dim sStatus As String = ""
                     Dim dtMultiDosage As New DataTable
                     Dim sAdvice As String = ""
 
@@ -186,7 +166,7 @@ Partial Class PR_CallFroms
 
                     End If
 
-                    ''<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<,,,,Adivce>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>
+                    ' Advice
                     If dtPrescription IsNot Nothing Then
 
                         If dtPrescription.Rows.Count > 0 Then
@@ -199,7 +179,7 @@ Partial Class PR_CallFroms
                             If IsAdded = False Then
                                 sHx.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                                 sHx.AppendLine("<table width='100%' border='0' class='SlipClass' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                                sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objBLL.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
+                                sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objGen.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
                                 sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + drFilter("DOC_NAME") & "</td>")
                                 sHx.AppendLine("</tr></table>")
                                 sHx.AppendLine("</div>")
@@ -223,13 +203,13 @@ Partial Class PR_CallFroms
                             dtReqDatePrev = Nothing
                             For Each dr As DataRow In dtPrescription.Select("", "REQDATE desc")
                                 If Not IsDBNull(dr("ReqDate")) Then
-                                    objBLL.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
+                                    objGen.ConvertToDate(dr("ReqDate"), dtReqDate, "dd/MM/yyyy hh:mm:ss tt")
                                 End If
                                 If dtReqDate <> dtReqDatePrev Then
                                     dtReqDatePrev = dtReqDate
                                     sHx.AppendLine("<tr>")
                                     If Not IsDBNull(dr("ReqDate")) Then
-                                        sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='6' ><u>" & objBLL.GetDateString(dr("ReqDate"), "dd/MM/yyyy hh:mm:ss tt") & "</u></td>")
+                                        sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='6' ><u>" & objGen.GetDateString(dr("ReqDate"), "dd/MM/yyyy hh:mm:ss tt") & "</u></td>")
                                     Else
                                         sHx.AppendLine("<td class='TableData' style='font-weight:bold;text-align:left;padding:10px;' colspan='6' ><u>" & """" & "</u></td>")
                                     End If
@@ -277,22 +257,22 @@ Partial Class PR_CallFroms
                                     sHx.AppendLine("<td class='TableData' style='text-align:left;'>" & IIf(IsDBNull(dr("Period")), "", dr("Period")) & " " & IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc")) & "</td>")
 
                                 End If
-                                sHx.AppendLine("<td class='TableData' style='text-align:left;'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")))) & "</td>")
+                                sHx.AppendLine("<td class='TableData' style='text-align:left;'>" & HttpUtility.HtmlEncode(Convert.ToString(dr("Remarks"))) & "</td>")
                                 sHx.AppendLine("<td class='TableData' style='text-align:Right'>" & IIf(IsDBNull(dr("Total_Qty")), "", dr("Total_Qty")) & "</td>")
                                 If dr("ADV_STATUS") = 1 Then
-                                    sDec = "Stop"
+                                    sStatus = "Stop"
                                 ElseIf dr("ADV_STATUS") = 2 Then
-                                    sDec = "Continue"
+                                    sStatus = "Continue"
                                 ElseIf dr("ADV_STATUS") = 3 Then
-                                    sDec = "Stop After Course"
+                                    sStatus = "Stop After Course"
                                 ElseIf dr("ADV_STATUS") = 4 Then
-                                    sDec = "Stat & Continue"
+                                    sStatus = "Stat & Continue"
                                 ElseIf dr("ADV_STATUS") = 5 Then
-                                    sDec = "Stat"
+                                    sStatus = "Stat"
                                 Else
-                                    sDec = ""
+                                    sStatus = ""
                                 End If
-                                sHx.AppendLine("<td class='TableData'>" & sDec & "</td>")
+                                sHx.AppendLine("<td class='TableData'>" & sStatus & "</td>")
                                 sHx.AppendLine("</tr>")
                             Next
                             sHx.AppendLine("</table>")
@@ -304,7 +284,7 @@ Partial Class PR_CallFroms
                         If IsAdded = False Then
                             sHx.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                             sHx.AppendLine("<table width='100%' border='0' class='SlipClass' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objBLL.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
+                            sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & objGen.GetDateString(drFilter("VSD_DATE"), "dd/MM/yyyy") & "</td>")
                             sHx.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + drFilter("DOC_NAME") & "</td>")
                             sHx.AppendLine("</tr></table>")
                             sHx.AppendLine("</div>")
@@ -327,7 +307,7 @@ Partial Class PR_CallFroms
             PatientRecordDiv.InnerHtml = sResult
 
         Catch ex As Exception
-            objBLL.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

@@ -51,11 +51,7 @@ Partial Public Class PR_CallFroms
 
             Dim objInPatientBL As New InPatientBLL()
             Dim dtAdmissions As New DataTable
-            Dim dthistory As New DataTable
             Dim dt As New DataTable
-            Dim objHospitalDtls As New HospitalBLL()
-            Dim sIPPatientInfo As String = ""
-            Dim sIPDocInfo As String = ""
             Dim htmlData As String = ""
             Dim objHospitalSettingsDto As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto()
             objHospitalSettingsDto = New Cylaza.Mediware.CAS.Domain.SettingsBLL().GetHospitalSettings()
@@ -198,7 +194,7 @@ Partial Public Class PR_CallFroms
                 ' Both admission tables are hidden only when all five order fields are null. If
                 ' any one is present, every label above is shown, including those with empty
                 ' values.
-                If IsDBNull(dt.Rows(0)("AHC_ISOLATION")) = True And IsDBNull(dt.Rows(0)("AHC_VITALSIGN")) = True And IsDBNull(dt.Rows(0)("AHC_DIET")) = True And IsDBNull(dt.Rows(0)("AHC_ACTIVITY")) = True And IsDBNull(dt.Rows(0)("AHC_PLAN")) = True Then
+                If IsDBNull(dt.Rows(0)("AHC_ISOLATION")) And IsDBNull(dt.Rows(0)("AHC_VITALSIGN")) And IsDBNull(dt.Rows(0)("AHC_DIET")) And IsDBNull(dt.Rows(0)("AHC_ACTIVITY")) And IsDBNull(dt.Rows(0)("AHC_PLAN")) Then
                     RunScript("$('#TblAdmissionSub').hide();", True)
                     RunScript("$('#TblAdmission').hide();", True)
                 End If
@@ -255,16 +251,11 @@ Partial Public Class PR_CallFroms
     Private Sub LoadNursingNote()
         Try
 
-            Dim objInsuarance As InsuranceBLL = New InsuranceBLL()
-            Dim objPatientDetails As New PatientBLL()
-            Dim objHospitalDtls As New HospitalBLL()
             Dim dtAdmissions As New DataTable
             Dim htmlData As String = ""
-            Dim sPtInfo As String = ""
             Dim sIPInfo As String = ""
             Dim objInPatient As New InPatientBLL()
 
-            Dim sPtTests As String = ""
             Dim dtDoctor As New DataTable
             Dim objDoctors As New DoctorBLL()
             Dim objGenFx = New GenFunction()
@@ -281,10 +272,6 @@ Partial Public Class PR_CallFroms
 
             ' Single quotes are doubled so the code stays inside the quoted filter literal.
             dtDoctor = objDoctors.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
-
-            If dtAdmissions.Rows.Count > 0 Then
-
-            End If
 
             sIPInfo = GenerateIpPatientInfo("")
             htmlData = htmlData.Replace("[tableIPPatientInfo]", sIPInfo)
@@ -322,16 +309,16 @@ Partial Public Class PR_CallFroms
             ' With no notes, a table with only the header row is still returned.
             If dtNursingNote.Rows.Count > 0 Then
                 Dim objGenFx = New GenFunction()
-                Dim dtStart As DateTime
-                Dim dtEnd As DateTime
+                Dim dtNoteDate As DateTime
+                Dim dtPrevNoteDate As DateTime
                 For Each drNursingnote As DataRow In dtNursingNote.Rows
                     html.AppendLine("<tr class='tr_fst_color'>")
-                    ' Only the date part before the first space is parsed. dtEnd starts at
+                    ' Only the date part before the first space is parsed. dtPrevNoteDate starts at
                     ' DateTime's default value, so the first row always shows its date. Later rows
                     ' leave the Date cell empty when they fall on the same day as the row just
                     ' before them. Grouping therefore depends on the rows arriving in date order.
-                    objGenFx.ConvertToDate(Split(drNursingnote("NursingNote_Date"))(0), dtStart, "dd/MM/yyyy")
-                    If dtEnd <> dtStart Then
+                    objGenFx.ConvertToDate(Split(drNursingnote("NursingNote_Date"))(0), dtNoteDate, "dd/MM/yyyy")
+                    If dtPrevNoteDate <> dtNoteDate Then
                         html.AppendLine("<td style='width:10%'>" & Server.HtmlEncode(Split(drNursingnote("NursingNote_Date"))(0)) & "</td>")
 
                     Else
@@ -346,7 +333,7 @@ Partial Public Class PR_CallFroms
                     html.AppendLine("</tr>")
                     ' This must run after the comparison above, so that each row is compared with
                     ' the previous row's date and not with its own.
-                    dtEnd = dtStart
+                    dtPrevNoteDate = dtNoteDate
                 Next
 
             End If

@@ -40,20 +40,12 @@ Partial Class PR_CallFroms
 
             If (dt_PatientInfo.Rows.Count > 0) Then
 
-                If (Not IsDBNull(dt_PatientInfo.Rows(0)("PatientName"))) Then
-                    strResult = strResult.Replace("[PNAME]", Server.HtmlEncode(StrConv(dt_PatientInfo.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)))
-                Else
-                    strResult = strResult.Replace("[PNAME]", Server.HtmlEncode(StrConv(dt_PatientInfo.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)))
-                End If
+                strResult = strResult.Replace("[PNAME]", Server.HtmlEncode(StrConv(dt_PatientInfo.Rows(0)("PatientName").ToString(), VbStrConv.ProperCase)))
 
-                If (Not IsDBNull(dt_PatientInfo.Rows(0)("YearAge"))) Then
-                    strResult = strResult.Replace("[AGE]", Server.HtmlEncode(dt_PatientInfo.Rows(0)("YearAge").ToString()))
-                Else
-                    strResult = strResult.Replace("[AGE]", Server.HtmlEncode(dt_PatientInfo.Rows(0)("YearAge").ToString()))
-                End If
+                strResult = strResult.Replace("[AGE]", Server.HtmlEncode(dt_PatientInfo.Rows(0)("YearAge").ToString()))
 
                 If (Not IsDBNull(dt_PatientInfo.Rows(0)("Sex"))) Then
-                    strResult = strResult.Replace("[SEX]", Server.HtmlEncode(CStr(oGenFunction.GetGender(dt_PatientInfo.Rows(0)("Sex")))))
+                    strResult = strResult.Replace("[SEX]", Server.HtmlEncode(oGenFunction.GetGender(dt_PatientInfo.Rows(0)("Sex"))))
                 Else
                     strResult = strResult.Replace("[SEX]", "")
                 End If
@@ -65,7 +57,7 @@ Partial Class PR_CallFroms
                 End If
 
                 If (Not IsDBNull(dt_PatientInfo.Rows(0)("AdmitDate"))) Then
-                    strResult = strResult.Replace("[DATE]", Server.HtmlEncode(CStr(oGenFunction.GetDateString(dt_PatientInfo.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:mm:ss tt"))))
+                    strResult = strResult.Replace("[DATE]", Server.HtmlEncode(oGenFunction.GetDateString(dt_PatientInfo.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:mm:ss tt")))
                 Else
                     strResult = strResult.Replace("[DATE]", "")
                 End If

@@ -28,17 +28,10 @@ Partial Class PR_CallFroms
 
         Dim GF As New GenFunction
         Try
-            Dim objIP As New InPatientBLL()
             Dim medrequest As New DataTable()
 
 
-            Dim radrequest As New DataTable()
-            Dim labrequest As New DataTable()
-            Dim vdate As String = ""
 
-
-            Dim objInfusionTransfusionDto As New InfusionTransfusionDto()
-            Dim objInfusionTransfusionBLL As New InfusionTransfusionBLL()
             Dim ptname As String = ""
 
             Dim pname As String = ""
@@ -58,12 +51,10 @@ Partial Class PR_CallFroms
             ptname = GenerateIpPatientInfo("")
             pname = pname.Replace("[tableIPPatientInfo]", ptname)
 
-            Dim strguides As String = ""
             GF.HospitalInformation(pname, "")
 
             Dim objIPConsult As New IPConsultBLL()
             Dim dtListIpConsult As New DataTable()
-            Dim LastVisitdt As String = ""
             Dim sbDetailsLink As New StringBuilder()
             Dim dvIpConsult As New DataView()
             ' Request returns Nothing when IP_NO is absent, so ToString throws and the sheet stays
@@ -74,15 +65,12 @@ Partial Class PR_CallFroms
             sbDetailsLink.AppendLine("<div  style=''>")
             ' With no consultations, only the empty wrapper div replaces [DetailsLink].
             If dtListIpConsult.Rows.Count > 0 Then
-                Dim cntIpConsult As Integer = 0
                 For Each drConsults As DataRow In dvIpConsult.ToTable.Rows
-
-                    cntIpConsult += 1
 
 
                     sbDetailsLink.AppendLine("<div style='float:left;width:100%;margin-bottom:10px;'>")
                     sbDetailsLink.AppendLine("<table width='100%' border='0' class='SlipClass' align='left' cellspacing='0' cellpadding='5' style='Margin-bottom:0px;'><tr>")
-                    sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & GF.GetDateString(drConsults("VSD_DATE"), ("dd/MM/yyyy hh:mm:ss tt")) & "</td>")
+                    sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & GF.GetDateString(drConsults("VSD_DATE"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
                     sbDetailsLink.AppendLine("<td style='text-align:left;width:40%;font-weight:bold;font-size:12px;border-bottom:1px dashed  gray;color:#0063C7;'>" & "Dr. " + HttpUtility.HtmlEncode(Convert.ToString(drConsults("DOC_NAME"))) & "</td>")
                     sbDetailsLink.AppendLine("</tr></table>")
                     sbDetailsLink.AppendLine("</div>")
@@ -97,7 +85,7 @@ Partial Class PR_CallFroms
 
                     ' Both the investigation rows and the consultation record are looked up by
                     ' OPN_KEY.
-                    dtls = objinv.LoadInvestigations(drConsults("OPN_KEY"), Nothing, Nothing, Nothing, Nothing, "")
+                    dtls = objinv.LoadInvestigations(drConsults("OPN_KEY"), InvestigationDto.InvestigationType.All, Nothing, Nothing, Nothing, "")
 
 
                     dtConsult = objIPConsult.GetIPConsultation(drConsults("OPN_KEY"))
@@ -151,7 +139,7 @@ Partial Class PR_CallFroms
                         ' vbProperCase capitalises each word, so "CBC PANEL" prints as "Cbc
                         ' Panel".
                         sbDetailsLink.AppendLine("<td class='TableData' style='text-align:left;'>" & HttpUtility.HtmlEncode(StrConv(dr("Description"), vbProperCase)) & "</td>")
-                        sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")))) & "</td>")
+                        sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(dr("Remarks"))) & "</td>")
                         sbDetailsLink.AppendLine("</tr>")
                     Next
                     If dtls.Rows.Count > 0 Then
@@ -172,7 +160,6 @@ Partial Class PR_CallFroms
                     Dim objMedicineRequest As New IPMedicineRequestBLL()
                     Dim MedicineCnt As Integer = 0
                     Dim dose As Double = 0
-                    Dim dvMedicine As New DataView()
                     medrequest = New DataTable()
                     ' Val reads only leading numeric text, so "12ab" gives 12 and "abc" gives 0. A
                     ' key of 0 or below skips the medicine lookup.
@@ -227,15 +214,15 @@ Partial Class PR_CallFroms
                             ' the description.
                             If (Not IsDBNull(DRow("PeriodType")) AndAlso DRow("PeriodType") = "T") And Not IsDBNull(DRow("Period")) AndAlso DRow("Period") = 0 Then
 
-                                sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(DRow("PeriodTypeDesc")), "", DRow("PeriodTypeDesc")))) & "</td>")
+                                sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(DRow("PeriodTypeDesc"))) & "</td>")
                             Else
-                                sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(DRow("Period")), "", DRow("Period")))) & " " & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(DRow("PeriodTypeDesc")), "", DRow("PeriodTypeDesc")))) & "</td>")
+                                sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(DRow("Period"))) & " " & HttpUtility.HtmlEncode(Convert.ToString(DRow("PeriodTypeDesc"))) & "</td>")
 
                             End If
 
 
                             sbDetailsLink.AppendLine("<td class='TableData' style='text-align:center'>" & IIf(IsDBNull(DRow("Total_Qty")), "", DRow("Total_Qty")) & "</td>")
-                            sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(DRow("Remarks")), "", DRow("Remarks")))) & "</td>")
+                            sbDetailsLink.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(DRow("Remarks"))) & "</td>")
                             sbDetailsLink.AppendLine("</tr>")
 
 
