@@ -3,6 +3,7 @@ Public Class RegistrationTests
     <Fact>
     Public Sub RegistrationShowsThePatientWithVisitsAndAdmission()
         Dim ptNo As Long = NewPatient("mary registration", "F")
+        Sql("UPDATE patient SET ptc_pradd1 = 'PO Box 9', ptc_pradd2 = 'Kochi' WHERE pt_no = @p0", ptNo)
         Sql("INSERT INTO department VALUES ('TD2', 'test surgery') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO visit (pt_no, vsd_date, do_code, dep_code) VALUES (@p0, '2024-03-05 10:00', 'TDR1', 'TD1'), (@p0, '2024-04-07 11:00', 'TDR1', 'TD2')", ptNo)
         Sql("INSERT INTO admission (ip_no, pt_no, admitdate, do_code, dep_code) VALUES (@p0, @p1, '2024-04-08 09:00', 'TDR1', 'TD2')", "R" & ptNo, ptNo)
@@ -16,6 +17,7 @@ Public Class RegistrationTests
         Assert.Contains("Test Surgery", html)
         Assert.Contains("> Admission</h2>", html)
         Assert.Contains("R" & ptNo, html)
+        Assert.Contains("<td>Po Box 9<br />Kochi<br />", html)
     End Sub
 
     <Fact>

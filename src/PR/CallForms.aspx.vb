@@ -225,26 +225,26 @@ Partial Public Class PR_CallFroms
                 End If
 
                 If Not IsDBNull(dt.Rows(0)("PTC_PRADD1")) Then
-                    PatientInfo = PatientInfo.Replace("[PAddress1]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD2").ToString(), VbStrConv.ProperCase)))
+                    PatientInfo = PatientInfo.Replace("[PAddress1]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD1").ToString(), VbStrConv.ProperCase)))
                 Else
-                    PatientInfo = PatientInfo.Replace("[PAddress1]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD2").ToString()))
+                    PatientInfo = PatientInfo.Replace("[PAddress1]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD1").ToString()))
                 End If
 
                 If Not IsDBNull(dt.Rows(0)("PTC_PRADD2")) Then
-                    PatientInfo = PatientInfo.Replace("[PAddress2]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD3").ToString(), VbStrConv.ProperCase)))
+                    PatientInfo = PatientInfo.Replace("[PAddress2]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD2").ToString(), VbStrConv.ProperCase)))
                 Else
-                    PatientInfo = PatientInfo.Replace("[PAddress2]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD3").ToString()))
+                    PatientInfo = PatientInfo.Replace("[PAddress2]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD2").ToString()))
                 End If
 
                 If Not IsDBNull(dt.Rows(0)("PTC_PRADD3")) Then
-                    PatientInfo = PatientInfo.Replace("[PAddress3]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD4").ToString(), VbStrConv.ProperCase)))
+                    PatientInfo = PatientInfo.Replace("[PAddress3]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD3").ToString(), VbStrConv.ProperCase)))
                 Else
-                    PatientInfo = PatientInfo.Replace("[PAddress3]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD4").ToString()))
+                    PatientInfo = PatientInfo.Replace("[PAddress3]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD3").ToString()))
                 End If
                 If Not IsDBNull(dt.Rows(0)("PTC_PRADD4")) Then
-                    PatientInfo = PatientInfo.Replace("[PAddress4]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD5").ToString(), VbStrConv.ProperCase)))
+                    PatientInfo = PatientInfo.Replace("[PAddress4]", Server.HtmlEncode(StrConv(dt.Rows(0)("PTC_PRADD4").ToString(), VbStrConv.ProperCase)))
                 Else
-                    PatientInfo = PatientInfo.Replace("[PAddress4]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD5").ToString()))
+                    PatientInfo = PatientInfo.Replace("[PAddress4]", Server.HtmlEncode(dt.Rows(0)("PTC_PRADD4").ToString()))
                 End If
                 If Not IsDBNull(dt.Rows(0)("PRPIN")) Then
                     PatientInfo = PatientInfo.Replace("[PPin]", Server.HtmlEncode(dt.Rows(0)("PRPIN").ToString()))
